@@ -1,0 +1,34 @@
+Imports System.Configuration
+Imports System.IO
+Public Class Log
+
+    Public Function MarcaLog(ByVal Campos As String, ByVal Valores As String)
+        Dim Idx As Integer
+        ' Nothing is written unless IndLogEnviaArchivo is exactly "S".
+        If ConfigurationSettings.AppSettings.Get("IndLogEnviaArchivo") = "S" Then
+            Dim File As StreamWriter
+            Try
+                Dim Archivolog As String = ConfigurationSettings.AppSettings.Get("ArchivoEnvioArchivolog")
+
+                ' One file per day, opened in append mode. The last four characters are dropped
+                ' and the date is inserted before the extension, so "envio.log" becomes "envio" +
+                ' yyyyMMdd + ".log".
+                File = New StreamWriter(Archivolog.Remove(Archivolog.Length - 4, 4) & Format(Now(), "yyyyMMdd").ToString & "." & Archivolog.Split(".")(1), True)
+                Try
+                    File.WriteLine("-----------------------------------------------------------------------------------------")
+                    File.WriteLine("Fecha Hora  :   " & Now.ToString)
+                    ' Campos and Valores are paired by position, so Valores needs at least as many
+                    ' "|" parts as Campos.
+                    For Idx = 0 To Campos.Split("|").Length - 1
+                        File.WriteLine("" & Campos.Split("|")(Idx) & "    :   " & Valores.Split("|")(Idx))
+                    Next
+                    File.WriteLine("-----------------------------------------------------------------------------------------")
+                Catch
+                End Try
+                File.Close()
+            Catch ex As Exception
+            End Try
+        End If
+    End Function
+
+End Class
