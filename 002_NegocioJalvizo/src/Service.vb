@@ -15,7 +15,7 @@ Public Class Service
     Inherits System.Web.Services.WebService
     Dim Param As New Parametros
     Dim objconn As New Coneccion
-    Dim strconn As String = Configuration.ConfigurationSettings.AppSettings.Get("BASEINTERMEDIA")
+    Dim strconn As String = System.Configuration.ConfigurationSettings.AppSettings.Get("BASEINTERMEDIA")
 #Region "FUNCIONES IMPORTANTES"
     Private Function GetMotivo(ByVal cliente As String, ByVal soporte As String, ByVal ordennro As String, ByVal estado As String, ByVal ordenid As String, ByVal tipo As String, ByVal encabezado As String, ByVal pie As String, ByVal accion As String) As String
         Dim notificacion As New Notificaciones.Notificaciones()

@@ -15,7 +15,7 @@ Imports System.Web.Mail
 Imports Notificaciones
 
 
-Partial Class RssFeedPage
+Partial Public Class RssFeedPage
     Inherits System.Web.UI.Page
 
     Protected WithEvents form1 As System.Web.UI.HtmlControls.HtmlForm
@@ -23,7 +23,7 @@ Partial Class RssFeedPage
     Private Sub getCanalRSS()
         Dim len As Integer
         Dim cada_cuantos_minutos As Integer
-        Dim writer As New Xml.XmlTextWriter(Response.OutputStream, System.Text.Encoding.UTF8)
+        Dim writer As New System.Xml.XmlTextWriter(Response.OutputStream, System.Text.Encoding.UTF8)
         Try
             cada_cuantos_minutos = Convert.ToInt32(ConfigurationManager.AppSettings("cada_cuantos_minutos_actualizar_rss").ToString)
         Catch ex As Exception

@@ -280,7 +280,7 @@ Public Class Libreria
     End Function
     '--------------------------------------------------------------
     Public Function ObtRutParteDV(ByVal rut As String) As String
-        Return rut.Substring(rut.Length - 2, 1)
+        Return rut.Substring(rut.Length - 1, 1)
     End Function
     '--------------------------------------------------------------
     Public Function FormatearItem(ByVal Valor As String, ByVal TipoFormato As String)
@@ -313,7 +313,7 @@ Public Class Libreria
     ''' fails only at run time.
     ''' </summary>
     Public Function ConfigurarBoton( _
-                ByVal btnConfigurar, _
+                ByVal btnConfigurar As Object, _
                 ByVal Evento As String, _
                 ByVal Atributo As String)
 
@@ -389,7 +389,7 @@ Public Class Libreria
 
         DSListarCodigos.Clear()
 
-        DSListarCodigos = ObjTablasCodigos.ListarCodigos(StrKeyConn, Param.GeneraDocXML("parametros"))
+        DSListarCodigos = ObjTablasCodigos.TablasCodigos(StrKeyConn, Param.GeneraDocXML("parametros"))
 
         ' The list is bound only when RevisarErrores reports 0; otherwise its previous items stay.
         ' Columns default to cod_glosa for text and cod_codigo for value.
@@ -455,7 +455,7 @@ Public Class Libreria
 
     End Function
 
-    Public Function FormatearRUTXML(ByRef objXML As Xml.XmlDataDocument, ByVal NomParametro As String) As String
+    Public Function FormatearRUTXML(ByRef objXML As System.Xml.XmlDataDocument, ByVal NomParametro As String) As String
         Dim xNode As XmlNode
         Try
             ' XmlDataDocument refuses edits through the XML API while its DataSet enforces
@@ -473,7 +473,7 @@ Public Class Libreria
 
     End Function
 
-    Public Function FormatoCampoXML(ByRef objXML As Xml.XmlDataDocument, ByVal NomParametro As String, ByVal Largo As Integer, ByVal Caracter As String, ByVal Alineado As String) As String
+    Public Function FormatoCampoXML(ByRef objXML As System.Xml.XmlDataDocument, ByVal NomParametro As String, ByVal Largo As Integer, ByVal Caracter As String, ByVal Alineado As String) As String
         Dim xNode As XmlNode
         Dim strIn As String
         Try
@@ -618,7 +618,7 @@ Public Class Libreria
             Return (False)
         End Try
     End Function
-    Public Function ConstruirTraking(ByRef objXML As Xml.XmlDataDocument, ByVal NomParametro As String) As String
+    Public Function ConstruirTraking(ByRef objXML As System.Xml.XmlDataDocument, ByVal NomParametro As String) As String
         Dim xNode As XmlNode
         Try
             objXML.DataSet.EnforceConstraints = False
@@ -991,7 +991,7 @@ Public Class Libreria
         End Try
 
     End Function
-    Public Function FormatearMontoXML(ByRef objXML As Xml.XmlDataDocument, ByVal NomParametro As String, Optional ByVal TipoFormato As String = "MONEDA") As String
+    Public Function FormatearMontoXML(ByRef objXML As System.Xml.XmlDataDocument, ByVal NomParametro As String, Optional ByVal TipoFormato As String = "MONEDA") As String
         Dim xNode As XmlNode
         Dim Monto As Decimal
         Dim Cultr As CultureInfo
@@ -1039,7 +1039,7 @@ Public Class Libreria
     ''' Raw node text goes to the formatters with no parse step, so each formatter's own fallback
     ''' handles non-numeric text.
     ''' </summary>
-    Public Function FormatearMontoDocXML(ByRef objXML As Xml.XmlDocument, ByVal NomParametro As String, Optional ByVal TipoFormato As String = "MONEDA") As String
+    Public Function FormatearMontoDocXML(ByRef objXML As System.Xml.XmlDocument, ByVal NomParametro As String, Optional ByVal TipoFormato As String = "MONEDA") As String
         Dim xNode As XmlNode
         Try
             For Each xNode In objXML.SelectNodes("//" & NomParametro)
@@ -1069,7 +1069,7 @@ Public Class Libreria
     End Function
 
     ' Formatea fechas de documentos completos 20020102 --> 02/01/2002 
-    Public Function FormatearFechaDocXML(ByRef objXML As Xml.XmlDocument, ByVal NomParametro As String, ByVal caracterdeseparacion As String) As String
+    Public Function FormatearFechaDocXML(ByRef objXML As System.Xml.XmlDocument, ByVal NomParametro As String, ByVal caracterdeseparacion As String) As String
         Dim xNode As XmlNode
         Dim Fechaini As String
         Try
@@ -1090,7 +1090,7 @@ Public Class Libreria
     End Function
 
     ' Formatea Fecha XML a un separador determinado.
-    Public Function FormatearFechaXML(ByRef objXML As Xml.XmlDataDocument, ByVal NomParametro As String, ByVal caracterdeseparacion As String) As String
+    Public Function FormatearFechaXML(ByRef objXML As System.Xml.XmlDataDocument, ByVal NomParametro As String, ByVal caracterdeseparacion As String) As String
         Dim xNode As XmlNode
         Dim Fechaini As String
 
@@ -1131,7 +1131,7 @@ Public Class Libreria
     Public Function FormatearNumeroExcel(ByVal Valor As String) As String
         Try
             Dim str As String
-            str = Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
+            str = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
             ' Every "." becomes the current culture's currency decimal separator, group dots
             ' included. For example, "1234.56" gives "1234,56" under a culture whose separator is
             ' ",".

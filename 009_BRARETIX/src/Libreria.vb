@@ -305,7 +305,7 @@ Public Class Libreria
 
     Public Function ObtRutParteDV(ByVal rut As String) As String
 
-        Return rut.Substring(rut.Length - 2, 1)
+        Return rut.Substring(rut.Length - 1, 1)
 
     End Function
 
