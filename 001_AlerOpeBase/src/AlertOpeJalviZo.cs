@@ -135,7 +135,7 @@ namespace AlerOpeBase
         [WebMethod]
         public bool ExecutaNoQuery(string sp)
         {
-            SqlConnection connection = new SqlConnection(this.connectionString);
+            SqlConnection connection = new SqlConnection(WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot").ConnectionStrings.ConnectionStrings["AccesoIMGlobal"].ConnectionString);
             SqlCommand command = new SqlCommand(sp, connection);
             bool flag1;
             try

@@ -1,0 +1,1 @@
+<%@ Application Inherits="AlerOpeBase.Global_asax" %>

@@ -1,0 +1,85 @@
+using System;
+using System.Collections.Specialized;
+using System.Data.SqlClient;
+using System.Linq;
+using System.Net;
+using System.Text;
+using System.Xml;
+using Xunit;
+
+// 001 AlertOpeJalviZo on the running host (./start), called over HTTP on orders of a user of its own.
+// The orders are in final states, which the Windows service leaves alone.
+public class AlertOpeJalviZoTests
+{
+    const string Url = "http://127.0.0.1:8020/MyWebSiteRoot/AlertOpeJalviZo.asmx/";
+    const string Conexion = "Data Source=127.0.0.1,1433;Initial Catalog=jalvizo;User ID=jalvizo;Password=jalvizo";
+    readonly string u = "alerta" + Guid.NewGuid().ToString("N").Substring(0, 10);
+
+    // An order of user u; fechaEstado is null until the Windows service or a channel writes a state.
+    void Orden(string nro, string fechaEstado = "null", string nroAr = "")
+    {
+        using (SqlConnection c = new SqlConnection(Conexion))
+        {
+            c.Open();
+            new SqlCommand("INSERT INTO orden (compania, ord_estado, ord_nro, ord_agnm_usr, ord_nro_ar, fecha_registro, fecha_estado) VALUES (7001, '20', '"
+                + nro + u + "', '" + u + "', '" + nroAr + "', '2026-03-05 10:00', " + fechaEstado + ")", c).ExecuteNonQuery();
+        }
+    }
+
+    static XmlDocument Llamar(string metodo, params string[] pares)
+    {
+        NameValueCollection form = new NameValueCollection();
+        for (int i = 0; i < pares.Length; i += 2) form.Add(pares[i], pares[i + 1]);
+        using (WebClient web = new WebClient())
+        {
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(Encoding.UTF8.GetString(web.UploadValues(Url + metodo, form)));
+            return doc;
+        }
+    }
+
+    // The ord_nro of the rows the procedure answered (table "Tabla"), without the user's suffix.
+    string[] Ordenes(XmlDocument ds)
+    {
+        return ds.SelectNodes("//Tabla/ord_nro").Cast<XmlNode>().Select(n => n.InnerText.Replace(u, "")).ToArray();
+    }
+
+    [Fact]
+    public void ConsultaNotificacionDaLasAlertasYActualizaNotificacionLasQuita()
+    {
+        Orden("A", "now()");
+        Orden("B");
+        Assert.Equal(new[] { "A" }, Ordenes(Llamar("ConsultaNotificacion", "Usuario", u)));
+        Llamar("ActualizaNotificacion", "Usuario", u);
+        Assert.Empty(Ordenes(Llamar("ConsultaNotificacion", "Usuario", u)));
+    }
+
+    [Fact]
+    public void ConsultaOrdenPorNumeroYFechaDeRegistro()
+    {
+        Orden("C");
+        Assert.Equal(new[] { "C" }, Ordenes(Llamar("ConsultaOrden", "Usuario", u, "FechaOrden", "05/03/2026", "NroOrden", "C" + u)));
+        Assert.Empty(Ordenes(Llamar("ConsultaOrden", "Usuario", u, "FechaOrden", "06/03/2026", "NroOrden", "C" + u)));
+    }
+
+    [Fact]
+    public void RestaurarAnulaReemplazaYListarAnulaReemplaza()
+    {
+        Orden("D");
+        Orden("E");
+        Orden("F", nroAr: "D" + u);
+        Assert.Equal("true", Llamar("RestaurarAnulaReemplaza", "Usuario", u, "NroOrdenAnt", "D" + u, "NroOrdenAR", "E" + u).DocumentElement.InnerText);
+        Assert.Equal(new[] { "E", "F" }, Ordenes(Llamar("ListarAnulaReemplaza", "Usuario", u, "Ord_nro", "D" + u)));
+    }
+
+    [Fact]
+    public void ExecutaNoQueryEjecutaYExecutaConsultaLoMuestra()
+    {
+        Orden("G");
+        string donde = " WHERE ord_nro = 'G" + u + "'";
+        Assert.Equal("true", Llamar("ExecutaNoQuery", "sp", "UPDATE orden SET explicacion = 'revisada'" + donde).DocumentElement.InnerText);
+        Assert.Equal("revisada", Llamar("ExecutaConsulta", "sp", "SELECT explicacion FROM orden" + donde).SelectSingleNode("//Table/explicacion").InnerText);
+        // A statement that fails answers false.
+        Assert.Equal("false", Llamar("ExecutaNoQuery", "sp", "UPDATE orden SET sin_columna = 1").DocumentElement.InnerText);
+    }
+}
