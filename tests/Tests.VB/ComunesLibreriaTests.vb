@@ -1,0 +1,219 @@
+Imports System.Globalization
+Imports System.Xml
+
+' 007_COMUNES Libreria: the helpers that need no service.
+Public Class ComunesLibreriaTests
+    Private ReadOnly Libr As New COMUNES.Libreria()
+
+    Private Shared Function Doc(ByVal xml As String) As XmlDataDocument
+        Dim d As New XmlDataDocument()
+        d.LoadXml(xml)
+        Return d
+    End Function
+
+    <Theory>
+    <InlineData("12.345.678-5", True)>
+    <InlineData(" 12345678-5 ", True)>
+    <InlineData("12345678-4", False)>
+    <InlineData("6-k", True)>
+    <InlineData("7920-0", True)>
+    <InlineData("0", False)>
+    <InlineData("000-0", False)>
+    <InlineData("5", False)>
+    <InlineData("1A-5", False)>
+    Public Sub ValidarRut(ByVal rut As String, ByVal esperado As Boolean)
+        Assert.Equal(esperado, Libr.ValidarRut(rut))
+    End Sub
+
+    <Theory>
+    <InlineData("12345678", "5")>
+    <InlineData("12.345.678", "5")>
+    <InlineData("6", "K")>
+    <InlineData("7920", "0")>
+    <InlineData("0", "")>
+    <InlineData("12a", "")>
+    Public Sub CalculaDVRUT(ByVal cuerpo As String, ByVal dv As String)
+        Assert.Equal(dv, Libr.CalculaDVRUT(cuerpo))
+    End Sub
+
+    <Fact>
+    Public Sub FormatoYPartesDelRut()
+        Assert.Equal("12.345.678-5", Libr.FormatearRut("123456785"))
+        Assert.Equal("12.345.678-5", Libr.FormatearRut(" 12.345.678-5"))
+        Assert.Equal("1-9", Libr.FormatearRut("19"))
+        Assert.Equal("123456785", Libr.DesFormatearRut("12.345 .678-5"))
+        Assert.Equal("12345678", Libr.ObtRutParteNum("123456785"))
+        Assert.Equal("5", Libr.ObtRutParteDV("123456785"))
+    End Sub
+
+    ' FormatearItem dispatches to each formatter; the pages run in es-CL.
+    <Theory>
+    <InlineData("1234567", "MONTO", "1.234.567")>
+    <InlineData("123456785", "RUT", "12.345.678-5")>
+    <InlineData("1234.5", "NUMERO", "1.234,50")>
+    <InlineData("20020102", "FECHA", "02/01/2002")>
+    <InlineData("143005", "HORA", "14:30:05")>
+    <InlineData("93005", "HORA", "9:30:05")>
+    <InlineData("abc", "OTRO", "abc")>
+    Public Sub FormatearItem(ByVal valor As String, ByVal tipo As String, ByVal esperado As String)
+        Using New Cultura()
+            Assert.Equal(esperado, Libr.FormatearItem(valor, tipo))
+        End Using
+    End Sub
+
+    ' es-CL input, as the pages pass it.
+    <Theory>
+    <InlineData("0", "0")>
+    <InlineData("1234567,6", "1.234.568")>
+    <InlineData("0,4", "")>
+    <InlineData("abc", "abc")>
+    Public Sub FormatearMontoRamas(ByVal monto As String, ByVal esperado As String)
+        Using New Cultura()
+            Assert.Equal(esperado, Libr.FormatearMonto(monto))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MonedaExcelYLimpiaFormato()
+        Using New Cultura() ' es-CL in, es-CO currency out
+            Assert.Equal(1234.5D.ToString("C", New CultureInfo("es-CO")), Libr.FormatearMontoMoneda("1234,5"))
+            Assert.Equal("abc", Libr.FormatearMontoMoneda("abc"))
+            Assert.Equal("1234,56", Libr.FormatearNumeroExcel("1234.56"))
+            Assert.Equal(1234.5D, Libr.LimpiaFormato("$1.234,5"))
+            Assert.Equal(0D, Libr.LimpiaFormato("x"))
+        End Using
+    End Sub
+
+    ' Dates are dd/MM/yyyy as the es-CL pages read them.
+    <Theory>
+    <InlineData("31/12/2005", True)>
+    <InlineData("12/31/2005", False)>
+    <InlineData("30/02/2005", False)>
+    <InlineData("1/1/2005", False)>
+    <InlineData("aa/12/2005", False)>
+    Public Sub ValidarFecha(ByVal fecha As String, ByVal esperado As Boolean)
+        Using New Cultura()
+            Assert.Equal(esperado, Libr.ValidarFecha(fecha))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CambioDeBase()
+        Assert.Equal("21I3V9", Libr.Dec2Any(123456789, 36))
+        Assert.Equal(123456789L, Libr.Any2Dec("21i3v9", 36))
+        Assert.Equal("", Libr.Dec2Any(0, 36))
+        Assert.Throws(Of ArgumentException)(Function() Libr.Dec2Any(-1, 36))
+        Assert.Throws(Of ArgumentException)(Function() Libr.Dec2Any(5, 1))
+        Assert.Throws(Of ArgumentException)(Function() Libr.Any2Dec("G", 16))
+        Dim d = Doc("<r><t>1295</t><t>x</t></r>")
+        Assert.Equal("-1", Libr.ConstruirTraking(d, "t"))
+        Assert.Equal("ZZ", d.SelectSingleNode("//t").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub RutYRellenoEnXml()
+        Dim d = Doc("<r><rut>123456785</rut><x><rut>19</rut></x><n>42</n></r>")
+        Assert.Equal("0", Libr.FormatearRUTXML(d, "rut"))
+        Assert.Equal("12.345.678-5|1-9", String.Join("|", d.SelectNodes("//rut").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
+        Assert.Equal("-1", Libr.FormatearRUTXML(Doc("<r><rut/></r>"), "rut"))
+        Assert.Equal("0", Libr.FormatoCampoXML(d, "n", 5, "0", "D"))
+        Assert.Equal("00042", d.SelectSingleNode("//n").InnerText)
+        Libr.FormatoCampoXML(d, "n", 7, "*", "I")
+        Libr.FormatoCampoXML(d, "n", 9, "#", "X")
+        Assert.Equal("00042**", d.SelectSingleNode("//n").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub MontosYFechasEnXml()
+        Using New Cultura() ' node text is en-US; output follows the es-CL pages
+            Dim d = Doc("<r><m>1234567</m><m>1234.5</m></r>")
+            Assert.Equal("0", Libr.FormatearMontoXML(d, "m", "MONTO"))
+            Assert.Equal("1.234.567|1.235", String.Join("|", d.SelectNodes("//m").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
+            d = Doc("<r><m>5</m><m>abc</m></r>")
+            Assert.Equal("-1", Libr.FormatearMontoXML(d, "m"))
+            Assert.Equal(5D.ToString("C", New CultureInfo("es-CO")), d.SelectSingleNode("//m").InnerText)
+            Dim x As New XmlDocument()
+            x.LoadXml("<r><m>1234567</m></r>")
+            Assert.Equal("0", Libr.FormatearMontoDocXML(x, "m", "MONTO"))
+            Assert.Equal("1.234.567", x.SelectSingleNode("//m").InnerText)
+        End Using
+        Dim f = Doc("<r><f>20020102</f><f>0</f><f/></r>")
+        Assert.Equal("0", Libr.FormatearFechaXML(f, "f", "-"))
+        Assert.Equal("02-01-2002||", String.Join("|", f.SelectNodes("//f").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
+        Assert.Equal("-1", Libr.FormatearFechaXML(Doc("<r><f>x</f></r>"), "f", "/"))
+        Dim g As New XmlDocument()
+        g.LoadXml("<r><f>20020102</f><f>x</f></r>")
+        Assert.Equal("-1", Libr.FormatearFechaDocXML(g, "f", "/"))
+        Assert.Equal("02/01/2002", g.SelectSingleNode("//f").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub LecturaYArmadoDeXml()
+        Dim ds = Libr.ComponeMensajeError("texto", "s", "t", "w", "m", "7")
+        Assert.Equal("texto", Libr.GetParametroXMLDs(ds, "gls_error"))
+        Assert.Equal("", Libr.GetParametroXMLDs(ds, "nada"))
+        Assert.Equal("-1", Libr.GetParametroXMLDs(Nothing, "gls_error"))
+        Assert.Equal("b", Libr.GetParametroXMLString("<r><x><a>b</a></x></r>", "a"))
+        Assert.Equal("-1", Libr.GetParametroXMLString("no es xml", "a"))
+
+        Dim x As New XmlDocument()
+        Libr.CreaRootXML(x, "raiz")
+        Libr.AgregaElementoSinTexto(x, "/raiz", "vacio")
+        Libr.AgregaElementoConTexto(x, "/raiz", "t", "a<b")
+        Libr.AgregaElementoCDATA(x, "/raiz", "c", "x&y")
+        Dim hijo As New XmlDocument()
+        hijo.LoadXml("<h><i>1</i><i>2</i></h>")
+        Libr.AgregaArbolXML(x, "/raiz", hijo, "//i", "lista")
+        Assert.Equal("<raiz><vacio /><t>a&lt;b</t><c><![CDATA[x&y]]></c><lista><i>1</i><i>2</i></lista></raiz>", x.OuterXml)
+    End Sub
+
+    <Fact>
+    Public Sub VariablesDeSesion()
+        Dim ds As New DataSet()
+        ds.ReadXml(New IO.StringReader("<d><usuario1><ctxID>A</ctxID><ctx_valor>1</ctx_valor></usuario1>" &
+            "<usuario1><ctxID>B</ctxID><ctx_valor>2</ctx_valor></usuario1><usuario2><parID>P</parID><par_valor>9</par_valor></usuario2></d>"))
+        Assert.Equal("2", Libr.RecuperarVariableSesion(ds, "B"))
+        Assert.Equal("", Libr.RecuperarVariableSesion(ds, "C"))
+        Assert.Equal("", Libr.RecuperarVariableSesion(ds, "o'k"))
+        Assert.Equal("9", Libr.RecuperarParametro(ds, "P"))
+        Assert.True(Libr.VerificaContexto(ds))
+        Assert.False(Libr.VerificaContexto(New DataSet()))
+    End Sub
+
+    <Fact>
+    Public Sub ErrorCompuestoSeLeeConRevisaErrores()
+        Dim gls = "", src = "", ws = "", met = "", num = ""
+        Dim ds = Libr.ComponeMensajeError("falla", "origen", "destino", "servicio", "metodo", "-7")
+        Assert.Equal("-7", Libr.RevisaErrores(ds, gls, src, ws, met, num))
+        Assert.Equal("falla|origen|servicio|metodo|", String.Join("|", gls, src, ws, met, num))
+        Assert.Equal("-2", Libr.RevisaErrores(Libr.ComponeMensajeError("g", "s", "t", "w", "m"), gls, src, ws, met, num))
+        Assert.Equal(-7, New COMUNES.TBIL.Errores().RevisarErrores(ds, Nothing, Nothing, "", "", True, False))
+    End Sub
+
+    <Fact>
+    Public Sub RevisaErroresSinErrorYConFalla()
+        Dim gls = "viejo", src = "", ws = "", met = "", num = ""
+        Dim ok As New DataSet()
+        ok.Tables.Add("usuario").Columns.Add("a")
+        ok.Tables(0).Rows.Add("1")
+        Assert.Equal("0", Libr.RevisaErrores(ok, gls, src, ws, met, num))
+        Assert.Equal("", gls)
+        Assert.Equal(0, New COMUNES.TBIL.Errores().RevisarErrores(ok, Nothing, Nothing, "", "", True, False))
+        Assert.Equal("-2", Libr.RevisaErrores(Nothing, gls, src, ws, met, num))
+        Assert.Equal("RevisaErrores", met)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorDesdeExcepcion()
+        Dim ds As DataSet
+        Try
+            Throw New InvalidOperationException("se cayó")
+        Catch ex As Exception
+            ds = Libr.ComponeMensajeError(ex, "Com_Libreria", "Prueba")
+        End Try
+        Dim gls = "", src = "", ws = "", met = "", num = ""
+        Assert.Equal("-2", Libr.RevisaErrores(ds, gls, src, ws, met, num))
+        Assert.Equal("se cayó|Com_Libreria|Prueba", String.Join("|", gls, ws, met))
+        Assert.Equal("ErrorDesdeExcepcion", Libr.GetParametroXMLDs(ds, "tgt_error"))
+    End Sub
+End Class
