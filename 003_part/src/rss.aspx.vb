@@ -78,7 +78,7 @@ Partial Public Class RssFeedPage
             End If
             If Not String.IsNullOrEmpty(Request.QueryString("orden")) Then
                 orden = Request.QueryString("orden")
-                sql = String.Format("{0} where ordid = '{1}'", sql, orden.Replace("'", "''"))
+                sql = String.Format("{0} {1} ordid = '{2}'", sql, If(sql.Contains(" where "), "and", "where"), orden.Replace("'", "''"))
             End If
             ds = CType(cnx.executeQuery(sql, baseruta), DataSet)
         Catch ex As Exception

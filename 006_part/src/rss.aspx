@@ -1,0 +1,9 @@
+<%@ Page Inherits="rss" AutoEventWireup="false" %>
+<!DOCTYPE html>
+<html>
+<head><title>Ordenes Rechazadas</title></head>
+<body>
+  <form id="form1" runat="server">
+  </form>
+</body>
+</html>
