@@ -74,7 +74,7 @@ Public Class Com_Navegador
         Dim dsCP As DataSet
         ' The flag is stripped here and prepended again below, so the stored query string
         ' carries it exactly once.
-        Dim strQueryString As String = Request.ServerVariables("QUERY_STRING").Replace("PostBack=si&", "")
+        Dim strQueryString As String = Request.ServerVariables("QUERY_STRING").Replace("PostBack=si&", "").Replace("PostBack=no&", "")
 
         exito = True
 

@@ -1,0 +1,2 @@
+<%@ Control Inherits="COMUNES.TBIL.Com_MsgError" %>
+<asp:Label id="lblMsgError" runat="server" Visible="false" />

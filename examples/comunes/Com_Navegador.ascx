@@ -1,0 +1,2 @@
+<%@ Control Inherits="COMUNES.Com_Navegador" %>
+<asp:Label id="lblStack" runat="server" />
