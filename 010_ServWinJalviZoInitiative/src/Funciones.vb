@@ -85,7 +85,6 @@ Module Funciones
 
                     Dim xmldoc As New System.Xml.XmlDataDocument()
                     Dim xmlnode As System.Xml.XmlNodeList
-                    Dim iTot As Integer
 
                     ' The reply is expected to come without an XML declaration. One already
                     ' present would make LoadXml reject the document, and the outer catch would
@@ -97,10 +96,6 @@ Module Funciones
                     xmldoc.XmlResolver = Nothing
                     xmldoc.LoadXml(resultado)
                     xmlnode = xmldoc.SelectNodes("//ERROR")
-                    ' iTot is the number of non-zero errors minus one, so it is -1 when there are
-                    ' none and the inner loop below does not run.
-                    iTot = xmldoc.SelectNodes("//ERROR[ERRORID!=0]").Count - 1
-                    Dim RecorreNodoslocal As Integer
 
 
                     hLogs.MarcaLog("Retorno XML", resultado)
@@ -134,7 +129,6 @@ Module Funciones
 
                             For Each whatevernodemensaje As Xml.XmlNode In xmlnode
 
-                                For RecorreNodoslocal = 0 To iTot
                                     ' The positions are fixed: the first child of ERROR is taken
                                     ' as the code and the second as the message. A reply with its
                                     ' elements in another order is read wrongly or throws.
@@ -145,7 +139,6 @@ Module Funciones
                                         mensajerechazo &= "<mot_rechazo><![CDATA[" & whatevernodemensaje.ChildNodes.Item(1).ChildNodes.Item(0).InnerText & "]]></mot_rechazo>"
                                         mensajerechazo &= "</Tema>"
                                     End If
-                                Next
                             Next
 
                             mensajerechazo &= "</rechazo>"
@@ -336,11 +329,9 @@ Module Funciones
                                     xmlnodeMensaje = xmldoc.SelectNodes("//MENSAJE[ERROR]")
 
                                     Dim i As Integer = 0
-                                    Dim tot0 As Integer
                                     Dim tot1 As Integer
 
                                     tot1 = xmldoc.SelectNodes("//REGISTRODETALLE").Count - 1
-                                    tot0 = xmldoc.SelectNodes("//MENSAJE[ERROR]").Count - 1
 
                                     Dim mensajerechazo As String
 
@@ -357,7 +348,6 @@ Module Funciones
                                         mensajerechazo = "<rechazo>"
                                         For Each nodemensaje In xmlnodeMensaje
 
-                                            For i = 0 To tot0
                                                 ' In MENSAJE, child 0 is read as the order number
                                                 ' and child 3 as the error element. Those positions
                                                 ' must match the service reply.
@@ -368,7 +358,6 @@ Module Funciones
                                                     mensajerechazo &= "<mot_rechazo>" & nodemensaje.ChildNodes.Item(3).ChildNodes.Item(1).InnerText & "</mot_rechazo>"
                                                     mensajerechazo &= "</enc>"
                                                 End If
-                                            Next
                                         Next
 
                                         For Each nodedetail In xmlnode
@@ -479,21 +468,17 @@ Module Funciones
                         Dim xmldoc As New System.Xml.XmlDataDocument()
                         Dim xmlnodeMensaje As System.Xml.XmlNodeList
                         Dim nodemensaje As System.Xml.XmlNode
-                        Dim TotRechazos As Integer
-                        Dim j As Integer
 
                         ' In this branch the detail listing returned an error, so its own dataset
                         ' is read for the reasons. The half-built order message is discarded and
                         ' never sent.
                         xmldoc.LoadXml(dsDetalleOrdenes.GetXml)
                         xmlnodeMensaje = xmldoc.SelectNodes("//usuario1")
-                        TotRechazos = xmldoc.SelectNodes("//usuario1").Count - 1
 
                         Dim febos_estado As String = "24"
                         Dim Estado As String
                         Estado = "<rechazo>"
                         For Each nodemensaje In xmlnodeMensaje
-                            For j = 0 To TotRechazos
                                 ' febos_estado keeps the value from the last usuario1 node read,
                                 ' with dashes removed. For example, "-21" becomes "21". When no
                                 ' usuario1 node exists, it stays "24", and that value becomes the
@@ -505,7 +490,6 @@ Module Funciones
                                     Estado &= "<mot_rechazo>" & nodemensaje.ChildNodes.Item(1).ChildNodes.Item(0).InnerText & "</mot_rechazo>"
                                     Estado &= "</detalles>"
                                 End If
-                            Next
                         Next
                         Estado &= "</rechazo>"
 
