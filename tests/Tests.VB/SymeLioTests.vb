@@ -29,15 +29,6 @@ Public Class SymeLioTests
         Return id
     End Function
 
-    ' The XML the Windows service sends: BRARETIX.Parametros under root "parametros".
-    Private Shared Function Parametros(ParamArray pares() As String) As String
-        Dim p As New BRARETIX.Parametros()
-        For i As Integer = 0 To pares.Length - 1 Step 2
-            p.Agregar(pares(i), pares(i + 1))
-        Next
-        Return p.GeneraDocXML("parametros")
-    End Function
-
     Private Shared Function Leer(xml As String) As XmlDocument
         Dim d As New XmlDocument()
         d.LoadXml(xml)
