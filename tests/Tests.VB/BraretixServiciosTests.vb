@@ -64,7 +64,12 @@ Public Class BraretixServiciosTests
 
     <Fact>
     Public Sub SinSesionValidaVaDondeLaMandaErrores()
-        Assert.Equal("/Ejemplos/BRARETIX/Error.aspx", New Visita().Pedir("/Ejemplos/BRARETIX/Sesion.aspx?pasa=si&ex=NADA"))
+        Dim v As New Visita
+        Assert.Equal("/Ejemplos/BRARETIX/Error.aspx", v.Pedir("/Ejemplos/BRARETIX/Sesion.aspx?pasa=si&ex=NADA"))
+        Assert.Null(v.Pedir("/Ejemplos/BRARETIX/Error.aspx"))
+        Assert.Contains("un error", v.Html)
         Assert.Equal("/Ejemplos/BRARETIX/SinAcceso.aspx", New Visita().Pedir("/Ejemplos/BRARETIX/Middle.aspx"))
+        Assert.Null(v.Pedir("/Ejemplos/BRARETIX/SinAcceso.aspx"))
+        Assert.Contains("No tiene acceso", v.Html)
     End Sub
 End Class

@@ -1,0 +1,2 @@
+<%@ Page %>
+<html><body><p>Ocurri&oacute; un error al atender la p&aacute;gina.</p></body></html>
