@@ -328,7 +328,7 @@ INSERT INTO rss_estado (ord_estado, rss_tipo, rss_accion, rss_encabezado, rss_pi
      E'La orden {0} del cliente {1} ha sido {2} por el canal {3} por:\r\n', ''),
     ('23', 2, 'rechazada',
      E'La orden {0} del cliente {1} ha sido {2} por el canal {3} por:\r\n', ''),
-    ('24', 3, 'rechazada',
+    ('24', 2, 'rechazada',
      E'La orden {0} del cliente {1} ha sido {2} por el canal {3} por datos insuficientes:\r\n', ''),
     ('25', 2, 'rechazada',
      E'La orden {0} del cliente {1} ha sido {2} por una falla técnica al enviarla al canal {3}:\r\n', ''),

@@ -184,7 +184,7 @@ Public Class rss
                     If datos.Tables.Count() <> 0 Then
                         For Each detalle As DataRow In datos.Tables(0).Rows
                             sAviso = detalle("ord_motivo_rechazo").ToString
-                            sMensaje = sMensaje & sAviso & "<br><br>"
+                            sMensaje = sMensaje & TranslateMotivoRechazo.GetMotivoRechazo(sAviso) & "<br><br>"
                         Next
                     End If
 

@@ -23,7 +23,7 @@ Public Class RssDatos
         Dim det() As String = DetIds(CLng(Id("20")))
         Responder(Id("20"), "20", Rechazo(Nothing, det(0), "No exhibido uno", det(1), "No exhibido dos"))
         Responder(Id("21"), "21", Rechazo("Tarifa no vigente"))
-        Responder(Id("24"), "24", "Datos insuficientes: falta el contrato")
+        Responder(Id("24"), "24", Rechazo("Datos insuficientes: falta el contrato"))
         Responder(Id("otro"), "22", Rechazo("Otro usuario"))
         Responder(Id("10"), "10")
         Call New ServWinJalviZoInitiative.SWInitiative.SWInitiative().ACTUALIZAR_ORDENES_PUBLICIDAD(Parametros("ORDID", Id("5"), "ESTADO", "5", "MOTIVO", Rechazo("Spot fuera de norma")))
@@ -74,7 +74,7 @@ Public Class RssTests
         Assert.Equal("Orden " & d.Nro("20") & " rechazada (20) a Resp " & d.Nro("20"), f(d.Id("20")).Title.Text)
         Assert.Equal("2025-12-15 10:30", f(d.Id("21")).PublishDate.ToString("yyyy-MM-dd HH:mm"))
         Assert.Contains("La orden " & d.Nro("21") & " del cliente Cliente " & d.Nro("21") & " ha sido rechazada por el canal Soporte " & d.Nro("21"), desc("21"))
-        ' rss_tipo 1: the lines not aired, then the foot; 2: the reason translated; 3: the reason as stored.
+        ' rss_tipo 1: the lines not aired, then the foot; 2: the reason translated.
         Assert.Matches("(?s)No exhibido (uno|dos)<br><br>.*No exhibido (uno|dos)<br><br>Debe revisar", desc("20"))
         Assert.EndsWith(vbLf & "Tarifa no vigente<br><br>", desc("21"))
         Assert.EndsWith(vbLf & "Spot fuera de norma<br><br>", desc("5"))
@@ -90,7 +90,7 @@ Public Class RssTests
         Assert.Equal("Orden " & d.Nro("24") & " Rechazada (24) a Resp " & d.Nro("24"), f(d.Id("24")).Title.Text)
         Assert.InRange(f(d.Id("24")).PublishDate, DateTimeOffset.Now.AddHours(-1), DateTimeOffset.Now.AddHours(1))
         Dim cabeza = Function(k As String) "La orden " & d.Nro(k) & " del cliente Cliente " & d.Nro(k) & " ha sido rechazada por el canal Soporte " & d.Nro(k) & " por: <br><br>"
-        ' 20: the lines not aired and what to do; 5, 21-23: the reason translated; 24: as stored.
+        ' 20: the lines not aired and what to do; 5, 21-24: the reason translated, not its markup.
         Assert.Matches("^" & cabeza("20") & "[^<]*No exhibido (uno|dos)<br><br>[^<]*No exhibido (uno|dos)<br><br>Debe revisar la exhibición de los programas antes descritos y generar un Anula/Reemplaza.$", desc("20"))
         Assert.Equal(cabeza("21") & "Tarifa no vigente<br><br>", desc("21"))
         Assert.Equal(cabeza("5") & "Spot fuera de norma<br><br>", desc("5"))
