@@ -1,8 +1,7 @@
 // A replacement for SQL Server's wire protocol (TDS), not part of the product: it speaks TDS 7.4 as
 // Mono's System.Data.SqlClient uses it and hands every batch and procedure call to PostgreSQL (Npgsql).
 // It holds no procedure logic: a stored procedure call runs the PostgreSQL function of the same name.
-//
-// Environment: SQLSERVER_LISTEN (default 127.0.0.1:1433), PG_HOST (127.0.0.1), PG_PORT (5432).
+// It listens on 127.0.0.1:1433 and logs in to PostgreSQL on 127.0.0.1:5432 as the client's user.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -24,13 +23,9 @@ namespace SqlServerReplacement
         static void Main()
         {
             Encoding.RegisterProvider(CodePagesEncodingProvider.Instance);
-            string listen = Environment.GetEnvironmentVariable("SQLSERVER_LISTEN") ?? "127.0.0.1:1433";
-            int colon = listen.LastIndexOf(':');
-            string host = listen.Substring(0, colon);
-            IPAddress address = IPAddress.TryParse(host, out var a) ? a : Dns.GetHostAddresses(host)[0];
-            var listener = new TcpListener(address, int.Parse(listen.Substring(colon + 1)));
+            var listener = new TcpListener(IPAddress.Loopback, 1433);
             listener.Start();
-            Console.WriteLine("SQL Server replacement listening on " + listen);
+            Console.WriteLine("SQL Server replacement listening on 127.0.0.1:1433");
             while (true)
             {
                 TcpClient client = listener.AcceptTcpClient();
@@ -198,8 +193,8 @@ namespace SqlServerReplacement
             {
                 var csb = new NpgsqlConnectionStringBuilder
                 {
-                    Host = Environment.GetEnvironmentVariable("PG_HOST") ?? "127.0.0.1",
-                    Port = int.Parse(Environment.GetEnvironmentVariable("PG_PORT") ?? "5432"),
+                    Host = "127.0.0.1",
+                    Port = 5432,
                     Username = user,
                     Password = Encoding.Unicode.GetString(pwd),
                     ApplicationName = "sqlserver-replacement",
@@ -237,7 +232,7 @@ namespace SqlServerReplacement
             var w = new W();
             try
             {
-                RunStatements(w, sql, new List<object>(), 0xFD);
+                RunStatements(w, sql, new List<string>(), 0xFD);
                 w.Done(0xFD, 0, 0);
             }
             catch (Exception e) { Failed(w, e, 0xFD); }
@@ -245,12 +240,11 @@ namespace SqlServerReplacement
         }
 
         /// <summary>Runs SQL text, writing each result set; statements without one add to the final count.</summary>
-        void RunStatements(W w, string sql, List<object> args, int doneToken)
+        void RunStatements(W w, string sql, List<string> args, int doneToken)
         {
             using var cmd = new NpgsqlCommand(sql, pg) { CommandTimeout = 0 };
-            foreach (object v in args)
-                cmd.Parameters.Add(v is string s ? new NpgsqlParameter { NpgsqlDbType = NpgsqlDbType.Unknown, Value = s }
-                                                  : new NpgsqlParameter { Value = v ?? DBNull.Value });
+            foreach (string v in args)
+                cmd.Parameters.Add(new NpgsqlParameter { NpgsqlDbType = NpgsqlDbType.Unknown, Value = (object)v ?? DBNull.Value });
             using var r = cmd.ExecuteReader();
             do
             {
@@ -292,7 +286,7 @@ namespace SqlServerReplacement
                 else { name = Encoding.Unicode.GetString(d, p, nameLength * 2); p += nameLength * 2; }
                 p += 2;   // option flags
                 var names = new List<string>();
-                var values = new List<object>();
+                var values = new List<string>();
                 try
                 {
                     while (p < d.Length && d[p] != 0xFF && d[p] != 0xFE && d[p] != 0x80)
@@ -310,7 +304,7 @@ namespace SqlServerReplacement
             Send(w);
         }
 
-        void Call(W w, string name, int procId, List<string> names, List<object> values)
+        void Call(W w, string name, int procId, List<string> names, List<string> values)
         {
             try
             {
@@ -320,24 +314,23 @@ namespace SqlServerReplacement
                     // sp_executesql @stmt, @params, @name1 = v1, ...: @name becomes $n
                     var index = new Dictionary<string, int>();
                     for (int i = 2; i < names.Count; i++) index[names[i]] = i - 1;
-                    string sql = Regex.Replace((string)values[0], @"(?<!@)@(\w+)",
+                    string sql = Regex.Replace(values[0], @"(?<!@)@(\w+)",
                         m => index.TryGetValue(m.Groups[1].Value.ToLowerInvariant(), out int n) ? "$" + n : m.Value);
                     RunStatements(w, sql, values.Skip(2).ToList(), 0xFF);
                 }
                 else if (fn == null) throw new NotSupportedException("RPC procedure id " + procId + " is not supported by the replacement");
                 else
                 {
-                    string returns = null, kind = null;
-                    using (var look = new NpgsqlCommand("SELECT prorettype::regtype::text, prokind::text FROM pg_proc WHERE proname = $1 AND pg_function_is_visible(oid) LIMIT 1", pg))
+                    string returns = null;
+                    using (var look = new NpgsqlCommand("SELECT prorettype::regtype::text FROM pg_proc WHERE proname = $1 AND pg_function_is_visible(oid) LIMIT 1", pg))
                     {
                         look.Parameters.Add(new NpgsqlParameter { Value = fn });
-                        using var r = look.ExecuteReader();
-                        if (r.Read()) { returns = r.GetString(0); kind = r.GetString(1); }
+                        returns = look.ExecuteScalar() as string;
                     }
                     string call = Quote(fn) + "(" + string.Join(", ", names.Select((n, i) => Quote(n) + " => $" + (i + 1))) + ")";
                     using var cmd = new NpgsqlCommand { Connection = pg, CommandTimeout = 0 };
-                    foreach (object v in values)
-                        cmd.Parameters.Add(new NpgsqlParameter { NpgsqlDbType = NpgsqlDbType.Text, Value = (object)ToText(v) ?? DBNull.Value });
+                    foreach (string v in values)
+                        cmd.Parameters.Add(new NpgsqlParameter { NpgsqlDbType = NpgsqlDbType.Text, Value = (object)v ?? DBNull.Value });
                     if (returns == "refcursor")
                     {
                         Exec("BEGIN");   // the cursors live until COMMIT (an error rolls back in Failed)
@@ -352,11 +345,6 @@ namespace SqlServerReplacement
                             WriteResult(w, r, 0xFF);
                         }
                         Exec("COMMIT");
-                    }
-                    else if (returns == "void" || kind == "p")
-                    {
-                        cmd.CommandText = (kind == "p" ? "CALL " : "SELECT ") + call;
-                        cmd.ExecuteNonQuery();
                     }
                     else
                     {
@@ -373,48 +361,12 @@ namespace SqlServerReplacement
 
         static string Quote(string identifier) => "\"" + identifier.Replace("\"", "\"\"") + "\"";
 
-        static string ToText(object v) => v switch
-        {
-            null => null,
-            string s => s,
-            bool b => b ? "true" : "false",
-            DateTime t => t.ToString("yyyy-MM-dd HH:mm:ss.fff", Inv),
-            IFormattable f => f.ToString(null, Inv),
-            _ => v.ToString(),
-        };
-
-        /// <summary>One RPC parameter: TYPE_INFO, then the value (null for NULL).</summary>
-        static object ReadValue(byte[] d, ref int p)
+        /// <summary>One RPC parameter, all text as the callers send it: TYPE_INFO, then the value (null for NULL).</summary>
+        static string ReadValue(byte[] d, ref int p)
         {
             int type = d[p++];
             switch (type)
             {
-                case 0x26: case 0x68: case 0x6D: case 0x6F:   // INTN, BITN, FLTN, DATETIMN
-                {
-                    p++;   // max length
-                    int n = d[p++];
-                    int at = p;
-                    p += n;
-                    if (n == 0) return null;
-                    if (type == 0x68) return d[at] != 0;
-                    if (type == 0x6D) return n == 4 ? BitConverter.ToSingle(d, at) : BitConverter.ToDouble(d, at);
-                    if (type == 0x6F)
-                        return n == 4 ? new DateTime(1900, 1, 1).AddDays(U16(d, at)).AddMinutes(U16(d, at + 2))
-                                      : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(d, at)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(d, at + 4) * 10 / 3.0));
-                    return n switch { 1 => (object)(int)d[at], 2 => (int)BitConverter.ToInt16(d, at), 4 => BitConverter.ToInt32(d, at), _ => BitConverter.ToInt64(d, at) };
-                }
-                case 0x6A: case 0x6C:   // DECIMALN, NUMERICN
-                {
-                    p += 2;   // max length, precision
-                    byte scale = d[p++];
-                    int n = d[p++];
-                    if (n == 0) return null;
-                    var bits = new byte[16];
-                    Buffer.BlockCopy(d, p + 1, bits, 0, n - 1);
-                    var value = new decimal(BitConverter.ToInt32(bits, 0), BitConverter.ToInt32(bits, 4), BitConverter.ToInt32(bits, 8), d[p] == 0, scale);
-                    p += n;
-                    return value;
-                }
                 case 0xA7: case 0xAF: case 0xE7: case 0xEF:   // VARCHAR, CHAR, NVARCHAR, NCHAR
                 {
                     int max = U16(d, p);

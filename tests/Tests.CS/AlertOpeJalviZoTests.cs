@@ -15,14 +15,19 @@ public class AlertOpeJalviZoTests
     const string Conexion = "Data Source=127.0.0.1,1433;Initial Catalog=jalvizo;User ID=jalvizo;Password=jalvizo";
     readonly string u = "alerta" + Guid.NewGuid().ToString("N").Substring(0, 10);
 
-    // An order of user u; fechaEstado is null until the Windows service or a channel writes a state.
-    void Orden(string nro, string fechaEstado = "null", string nroAr = "")
+    // An order of user u; fechaEstado is empty (null) until the Windows service or a channel writes a state.
+    void Orden(string nro, string fechaEstado = "", string nroAr = "")
     {
         using (SqlConnection c = new SqlConnection(Conexion))
         {
             c.Open();
-            new SqlCommand("INSERT INTO orden (compania, ord_estado, ord_nro, ord_agnm_usr, ord_nro_ar, fecha_registro, fecha_estado) VALUES (7001, '20', '"
-                + nro + u + "', '" + u + "', '" + nroAr + "', '2026-03-05 10:00', " + fechaEstado + ")", c).ExecuteNonQuery();
+            SqlCommand cmd = new SqlCommand("INSERT INTO orden (compania, ord_estado, ord_nro, ord_agnm_usr, ord_nro_ar, fecha_registro, fecha_estado) "
+                + "VALUES (7001, '20', @nro, @usuario, @nroAr, '2026-03-05 10:00', NULLIF(@fechaEstado, '')::timestamp)", c);
+            cmd.Parameters.AddWithValue("@nro", nro + u);
+            cmd.Parameters.AddWithValue("@usuario", u);
+            cmd.Parameters.AddWithValue("@nroAr", nroAr);
+            cmd.Parameters.AddWithValue("@fechaEstado", fechaEstado);
+            cmd.ExecuteNonQuery();
         }
     }
 
@@ -47,7 +52,7 @@ public class AlertOpeJalviZoTests
     [Fact]
     public void ConsultaNotificacionDaLasAlertasYActualizaNotificacionLasQuita()
     {
-        Orden("A", "now()");
+        Orden("A", "2026-03-05 11:00");
         Orden("B");
         Assert.Equal(new[] { "A" }, Ordenes(Llamar("ConsultaNotificacion", "Usuario", u)));
         Llamar("ActualizaNotificacion", "Usuario", u);

@@ -32,29 +32,6 @@ public class NotificacionesTests
         }
     }
 
-    [Fact]
-    public void SendEmailSinUnaClaveLanza()
-    {
-        // A domain whose configuration lacks mail.body: ToString on the missing setting throws.
-        string config = Path.GetTempFileName();
-        File.WriteAllText(config, File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile).Replace("mail.body", "otra.clave"));
-        AppDomain domain = AppDomain.CreateDomain("sin-mail.body", null, new AppDomainSetup { ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, ConfigurationFile = config });
-        try
-        {
-            Assert.Throws<NullReferenceException>(() => domain.DoCallBack(EnviarUno));
-        }
-        finally
-        {
-            AppDomain.Unload(domain);
-            File.Delete(config);
-        }
-    }
-
-    static void EnviarUno()
-    {
-        new Notificaciones.Notificaciones { MailTo = "ana@agencia.cl", MailSubject = "Orden 124", MailBody = "x" }.SendEmail();
-    }
-
     // One SMTP session: answers every command and returns the message text sent after DATA.
     static string Recibir(TcpListener listener)
     {

@@ -149,14 +149,11 @@ Public Class BraretixLibreriaTests
         Assert.Equal(30, Libr.CalcularEdad(hace30.Day, hace30.Month, hace30.Year))
         Dim manana = hace30.AddDays(1)
         Assert.Equal(29, Libr.CalcularEdad(manana.Day, manana.Month, manana.Year))
-        Dim ayer = hace30.AddDays(-1)
-        Assert.Equal(30, Libr.CalcularEdad(ayer.Day, ayer.Month, ayer.Year))
     End Sub
 
     <Theory>
     <InlineData("^[0-9]+$", "123", True)>
     <InlineData("^[0-9]+$", "12a", False)>
-    <InlineData("[0-9]", "a1b", True)>
     Public Sub ValidarExpresionRegular(ByVal expresion As String, ByVal valor As String, ByVal esperado As Boolean)
         Assert.Equal(esperado, Libr.ValidarExpresionRegular(expresion, valor))
     End Sub

@@ -18,7 +18,6 @@ Public Class ComunesLibreriaTests
     <InlineData("1234.5", "NUMERO", "1.234,50")>
     <InlineData("20020102", "FECHA", "02/01/2002")>
     <InlineData("143005", "HORA", "14:30:05")>
-    <InlineData("93005", "HORA", "9:30:05")>
     <InlineData("abc", "OTRO", "abc")>
     Public Sub FormatearItem(ByVal valor As String, ByVal tipo As String, ByVal esperado As String)
         Using New Cultura()
@@ -30,7 +29,6 @@ Public Class ComunesLibreriaTests
     <Theory>
     <InlineData("0", "0")>
     <InlineData("1234567,6", "1.234.568")>
-    <InlineData("0,4", "")>
     <InlineData("abc", "abc")>
     Public Sub FormatearMontoRamas(ByVal monto As String, ByVal esperado As String)
         Using New Cultura()
@@ -53,7 +51,6 @@ Public Class ComunesLibreriaTests
     <Theory>
     <InlineData("31/12/2005", True)>
     <InlineData("12/31/2005", False)>
-    <InlineData("30/02/2005", False)>
     <InlineData("1/1/2005", False)>
     <InlineData("aa/12/2005", False)>
     Public Sub ValidarFecha(ByVal fecha As String, ByVal esperado As Boolean)

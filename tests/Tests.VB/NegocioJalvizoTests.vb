@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Linq
 Imports System.Net
@@ -8,10 +9,11 @@ Imports SWI = ServWinJalviZoInitiative.SWInitiative
 
 ' What NegocioJalvizoTests and RssTests share on the running host (./start): 002's Service by a
 ' plain SOAP 1.1 POST, SymeLio through the Windows service's own proxy (as 010 reaches it), and
-' reads of the database through 002's Coneccion.
+' the tests' own statements on the database.
 Friend Module Negocio
     Friend Const Sitio As String = "http://127.0.0.1:8020"
     Private Const Ns As String = "http://tempuri.org/"
+    Friend Const Conexion As String = "Data Source=127.0.0.1,1433;Initial Catalog=jalvizo;User ID=jalvizo;Password=jalvizo"
 
     ' Calls a web method of Service with its arguments as name/value pairs, each written as
     ' XmlSerializer writes it, and reads the method's result as T.
@@ -38,8 +40,20 @@ Friend Module Negocio
         Return CType(New XmlSerializer(GetType(T), New XmlRootAttribute(res.LocalName) With {.Namespace = Ns}).Deserialize(New XmlNodeReader(res)), T)
     End Function
 
-    Friend Function Sql(ByVal q As String) As DataTable
-        Return CType(New Coneccion().executeQuery(q, ConeccionTests.Conexion), DataSet).Tables(0)
+    ' A statement on the database with its values as parameters @p0, @p1, ... (sent as text).
+    Friend Function Sql(ByVal q As String, ByVal ParamArray valores() As Object) As DataTable
+        Using c As New SqlConnection(Conexion), a As New SqlDataAdapter(q, c)
+            For i As Integer = 0 To valores.Length - 1
+                a.SelectCommand.Parameters.AddWithValue("@p" & i, CStr(valores(i)))
+            Next
+            Dim t As New DataTable()
+            a.Fill(t)
+            Return t
+        End Using
+    End Function
+
+    Friend Function Valor(ByVal q As String, ByVal ParamArray valores() As Object) As Object
+        Return Sql(q, valores).Rows(0)(0)
     End Function
 
     Friend Function Unico() As String
@@ -90,7 +104,7 @@ Friend Module Negocio
     End Function
 
     Friend Function DetIds(ByVal ordid As Long) As String()
-        Return Sql("SELECT det_ordid FROM detalle_orden WHERE ordid = " & ordid & " ORDER BY det_ordid").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToArray()
+        Return Sql("SELECT det_ordid FROM detalle_orden WHERE ordid = @p0 ORDER BY det_ordid", ordid).Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()).ToArray()
     End Function
 End Module
 
@@ -111,7 +125,7 @@ Public Class NegocioJalvizoTests
     Public Sub RegistrarClientesGuardaElCliente()
         Dim r As Resultado = Llamar(Of Resultado)("RegistrarClientes", "cliente", New cliente With {.CLT_RUT = u, .CLT_RAZON_SOCIAL = "Razón " & u, .COMPANIA = compania, .EQUIVALENCIA = "EQ" & u})
         Assert.Equal(0, r.Estado)
-        Dim fila As DataRow = Sql("SELECT compania, clt_razon_social, equivalencia FROM cliente WHERE clt_id = " & r.ID).Rows(0)
+        Dim fila As DataRow = Sql("SELECT compania, clt_razon_social, equivalencia FROM cliente WHERE clt_id = @p0", r.ID).Rows(0)
         Assert.Equal({CObj(compania), "Razón " & u, "EQ" & u}, fila.ItemArray)
     End Sub
 
@@ -119,7 +133,7 @@ Public Class NegocioJalvizoTests
     Public Sub PublicarOrdenesGuardaSusDetallesSalvoSiSeRechaza()
         Dim r As Resultado = PublicarOrden(compania, "usr" & u, "O" & u, "", Linea("A" & u, "P1", 21), Linea("B" & u, "P2", 9))
         Assert.Equal(0, r.Estado)
-        Dim lineas As DataTable = Sql("SELECT det_ordidagm, prg_codmegatime, det_ord_fec, det_ord_horario, det_ord_valor FROM detalle_orden WHERE ordid = " & r.ID & " ORDER BY det_ordid")
+        Dim lineas As DataTable = Sql("SELECT det_ordidagm, prg_codmegatime, det_ord_fec, det_ord_horario, det_ord_valor FROM detalle_orden WHERE ordid = @p0 ORDER BY det_ordid", r.ID)
         Assert.Equal(2, lineas.Rows.Count)
         Assert.Equal({"A" & u, "P1", "2024-03-05 21:05", "1500"}, {lineas.Rows(0)(0).ToString(), lineas.Rows(0)(1).ToString(), CDate(lineas.Rows(0)(2)).Add(CDate(lineas.Rows(0)(3)).TimeOfDay).ToString("yyyy-MM-dd HH:mm"), lineas.Rows(0)(4).ToString()})
         Assert.Equal({"B" & u, "09:05"}, {lineas.Rows(1)(0).ToString(), CDate(lineas.Rows(1)(3)).ToString("HH:mm")})
@@ -127,7 +141,7 @@ Public Class NegocioJalvizoTests
         r = PublicarOrden(compania, "usr" & u, "R" & u, "10", Linea("C" & u, "P1", 21), Linea("D" & u, "P1", 22))
         Assert.Equal(1, r.Estado)
         Assert.NotEmpty(r.DESCRIPCION)
-        Assert.Equal(0L, CLng(Sql("SELECT count(*) FROM detalle_orden WHERE det_ordidagm IN ('C" & u & "', 'D" & u & "')").Rows(0)(0)))
+        Assert.Equal(0L, CLng(Valor("SELECT count(*) FROM detalle_orden WHERE det_ordidagm IN (@p0, @p1)", "C" & u, "D" & u)))
     End Sub
 
     <Fact>

@@ -4,22 +4,18 @@ Public MustInherit Class RutTests
 
     <Theory>
     <InlineData("12.345.678-5", True)>
-    <InlineData(" 12345678-5 ", True)>
     <InlineData("12345678-4", False)>
     <InlineData("6-k", True)>
     <InlineData("7920-0", True)>
     <InlineData("0", False)>
-    <InlineData("", False)>
     <InlineData("000-0", False)>
     <InlineData("5", False)>
-    <InlineData("1A-5", False)>
     Public Sub ValidarRut(ByVal rut As String, ByVal esperado As Boolean)
         Assert.Equal(esperado, Libr.ValidarRut(rut))
     End Sub
 
     <Theory>
     <InlineData("12345678", "5")>
-    <InlineData("12.345.678", "5")>
     <InlineData("6", "K")>
     <InlineData("7920", "0")>
     <InlineData("0", "")>

@@ -15,15 +15,12 @@ Public Class ServWinTests
     Private ReadOnly u As String = Guid.NewGuid().ToString("N").Substring(0, 10)
     Private ReadOnly negocio As New Service()
 
-    Private Shared Function Sql(q As String) As DataTable
-        Return CType(New Coneccion().executeQuery(q, ConeccionTests.Conexion), DataSet).Tables(0)
-    End Function
-
-    ' The rows of q (id, state, ...) once every state is final, or as they are after two minutes.
-    Private Shared Function Esperar(q As String, ParamArray finales As String()) As DataTable
+    ' The rows of q (id, state, ...) for the ids given as its parameters once every state is final,
+    ' or as they are after two minutes.
+    Private Shared Function Esperar(q As String, finales As String(), ParamArray ids As Object()) As DataTable
         Dim limite As Date = Now.AddMinutes(2)
         Do
-            Dim t As DataTable = Sql(q)
+            Dim t As DataTable = Sql(q, ids)
             If Now > limite OrElse t.Rows.Cast(Of DataRow)().All(Function(r) finales.Contains(r(1).ToString())) Then Return t
             Thread.Sleep(1000)
         Loop
@@ -52,7 +49,7 @@ Public Class ServWinTests
         Dim s2 As Integer = PublicarTema(Cliente, 30)
         Dim s5 As Integer = PublicarTema("", 0)
         Dim o21 As Integer = PublicarOrden("O21-", Cliente, "", Linea("SIN1-" & u, "P1"), Linea("SIN2-" & u, "P1"))
-        Dim temas As DataTable = Esperar("SELECT idtema, tma_estado, tma_cod_megatime, tma_motivo_rechazo FROM tema WHERE idtema IN (" & s2 & "," & s5 & ") ORDER BY idtema", "2", "5")
+        Dim temas As DataTable = Esperar("SELECT idtema, tma_estado, tma_cod_megatime, tma_motivo_rechazo FROM tema WHERE idtema IN (@p0, @p1) ORDER BY idtema", {"2", "5"}, s2, s5)
         Assert.Equal("2", temas.Rows(0)("tma_estado"))
         Dim codigo As String = temas.Rows(0)("tma_cod_megatime")
         Assert.NotEqual("0", codigo)
@@ -71,7 +68,7 @@ Public Class ServWinTests
         Dim o25 As Integer = PublicarOrden("O25-", Cliente, "", Enumerable.Range(1, 40).Select(Function(i) Linea(codigo, "P1", New String("x"c, 7000))).ToArray())
         Dim ordenes As DataTable = Esperar("SELECT o.ordid, o.ord_estado, o.ord_nro, (SELECT min(d.det_ordid) FROM detalle_orden d WHERE d.ordid = o.ordid) AS det, " &
             "coalesce((SELECT r.ord_motivo_rechazo FROM orden_rechazo r WHERE r.ordid = o.ordid ORDER BY r.id DESC LIMIT 1), '') AS motivo " &
-            "FROM orden o WHERE o.ordid IN (" & o10 & "," & o20 & "," & o21 & "," & o23 & "," & o25 & ") ORDER BY o.ordid", "10", "20", "21", "22", "23", "24", "25")
+            "FROM orden o WHERE o.ordid IN (@p0, @p1, @p2, @p3, @p4) ORDER BY o.ordid", {"10", "20", "21", "22", "23", "24", "25"}, o10, o20, o21, o23, o25)
         Dim fila = Function(id As Integer) ordenes.Select("ordid = " & id)(0)
 
         Assert.Equal("21", fila(o21)("ord_estado"))

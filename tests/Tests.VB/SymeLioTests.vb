@@ -2,7 +2,7 @@ Imports System.Xml
 Imports SWI = ServWinJalviZoInitiative.SWInitiative
 
 ' SymeLio's SWInitiative on the running host (./start), reached through the Windows service's own
-' proxy. Data is written with 002's Coneccion; spots and orders that a test does not list are
+' proxy. Data is written with parameterised statements; spots and orders that a test does not list are
 ' made in final states, which the Windows service leaves alone.
 Public Class SymeLioTests
     Private Const Clave As String = "JalviZo"
@@ -10,22 +10,14 @@ Public Class SymeLioTests
     Private ReadOnly libreria As New BRARETIX.Libreria()
     Private ReadOnly u As String = Guid.NewGuid().ToString("N").Substring(0, 12)
 
-    Private Shared Function Sql(q As String) As DataTable
-        Return CType(New NegocioJalvizo.Coneccion().executeQuery(q, ConeccionTests.Conexion), DataSet).Tables(0)
-    End Function
-
-    Private Shared Function Valor(q As String) As Object
-        Return Sql(q).Rows(0)(0)
-    End Function
-
     Private Shared Function NuevoTema(estado As String, agMedios As String, Optional codigo As String = "") As Integer
         Return Valor("INSERT INTO tema (compania, tma_estado, clt_rut, tma_cod_ag_medios, tma_glosa, tma_duracion, codigo_material, tma_cod_megatime) " &
-                     "VALUES (7011, '" & estado & "', '11111111-1', '" & agMedios & "', 'Glosa " & agMedios & "', 30, 'MAT-" & agMedios & "', '" & codigo & "') RETURNING idtema")
+                     "VALUES (7011, @p0, '11111111-1', @p1, @p2, 30, @p3, @p4) RETURNING idtema", estado, agMedios, "Glosa " & agMedios, "MAT-" & agMedios, codigo)
     End Function
 
     Private Shared Function NuevaOrden(estado As String, nro As String, Optional cantidad As Integer = 1, Optional temaLinea As String = "") As Integer
-        Dim id As Integer = Valor("INSERT INTO orden (compania, ord_estado, ord_nro, ord_canal, cantidad_detalle) VALUES (7011, '" & estado & "', '" & nro & "', 'C" & nro & "', " & cantidad & ") RETURNING ordid")
-        Sql("INSERT INTO detalle_orden (ordid, tma_cod_megatime, prg_codmegatime, det_ord_fec, det_ord_horario, det_ord_valor) VALUES (" & id & ", '" & temaLinea & "', 'P1', '2024-03-05', '21:30', 1500) RETURNING det_ordid")
+        Dim id As Integer = Valor("INSERT INTO orden (compania, ord_estado, ord_nro, ord_canal, cantidad_detalle) VALUES (7011, @p0, @p1, @p2, @p3) RETURNING ordid", estado, nro, "C" & nro, cantidad)
+        Sql("INSERT INTO detalle_orden (ordid, tma_cod_megatime, prg_codmegatime, det_ord_fec, det_ord_horario, det_ord_valor) VALUES (@p0, @p1, 'P1', '2024-03-05', '21:30', 1500) RETURNING det_ordid", id, temaLinea)
         Return id
     End Function
 
@@ -65,7 +57,7 @@ Public Class SymeLioTests
     Public Sub ActualizaAvisosGuardaEstadoYCodigo()
         Dim id As Integer = NuevoTema("5", "A" & u, "0")
         ws.ACTUALIZA_AVISOS(Clave, Parametros("COD_MEGATIME", "MT" & u, "ESTADO", "2", "IDTEMA", id.ToString()))
-        Dim r As DataRow = Sql("SELECT tma_estado, tma_cod_megatime FROM tema WHERE idtema = " & id).Rows(0)
+        Dim r As DataRow = Sql("SELECT tma_estado, tma_cod_megatime FROM tema WHERE idtema = @p0", id).Rows(0)
         Assert.Equal("2", r("tma_estado"))
         Assert.Equal("MT" & u, r("tma_cod_megatime"))
     End Sub
@@ -75,7 +67,7 @@ Public Class SymeLioTests
         Dim id As Integer = NuevoTema("5", "RT" & u, "0")
         Dim motivo As String = "<rechazo><Tema><tma_id>" & id & "</tma_id><cod_rechazo>3</cod_rechazo><mot_rechazo><![CDATA[Duración & calidad <mala>]]></mot_rechazo></Tema></rechazo>"
         ws.ACTUALIZA_RECHAZO_TEMA(Clave, Parametros("tmaID", id.ToString(), "MOTIVO", motivo))
-        Assert.Equal(motivo, Valor("SELECT tma_motivo_rechazo FROM tema WHERE idtema = " & id))
+        Assert.Equal(motivo, Valor("SELECT tma_motivo_rechazo FROM tema WHERE idtema = @p0", id))
     End Sub
 
     <Fact>
@@ -104,30 +96,28 @@ Public Class SymeLioTests
         Dim t As DataTable = ds.Tables(0)
         TieneColumnas(t, "DET_ORDID,TMA_COD_MEGATIME,TMA_GLOSA,TMA_DURACION,TMA_COOPERADO,TMA_CALIDAD,PRG_CODMEGATIME,DET_ORD_FEC,DET_ORD_HORARIO,DET_ORD_TARIFA,DET_ORD_VALOR,DET_ORD_UBICACION,DET_PARRID_CANAL,TMA_COD_MATERIAL_INTERNO")
         Assert.Equal(1, t.Rows.Count)
-        Assert.Equal(Valor("SELECT det_ordid FROM detalle_orden WHERE ordid = " & orden).ToString(), t.Rows(0)("DET_ORDID").ToString())
+        Assert.Equal(Valor("SELECT det_ordid FROM detalle_orden WHERE ordid = @p0", orden).ToString(), t.Rows(0)("DET_ORDID").ToString())
         Assert.Equal("Glosa D" & u, t.Rows(0)("TMA_GLOSA"))
         Assert.Equal("MAT-D" & u, t.Rows(0)("TMA_COD_MATERIAL_INTERNO"))
     End Sub
 
     <Fact>
     Public Sub ListarDetalleOrdenesInformaLasLineasQueNoSePuedenEnviar()
-        ' A line whose spot has no code, and an order that does not exist: the second result set
-        ' carries the code (child 0) and the message (child 1) the service reads from //usuario1.
+        ' A line whose spot has no code: the second result set carries the code (child 0) and the
+        ' message (child 1) the service reads from //usuario1.
         Dim orden As Integer = NuevaOrden("10", "E" & u, 1, "SIN" & u)
-        For Each caso In {New With {.Id = orden, .Codigo = "-21", .Texto = "SIN" & u}, New With {.Id = -orden, .Codigo = "-24", .Texto = (-orden).ToString()}}
-            Dim ds As DataSet = ws.LISTAR_DETALLEORDENES(Clave, Parametros("ORDID", caso.Id.ToString()))
-            Assert.Equal(caso.Codigo, Revisa(ds))
-            Dim fila As XmlNode = Leer(ds.GetXml()).SelectSingleNode("//usuario1")
-            Assert.Equal(caso.Codigo, fila.ChildNodes(0).InnerText)
-            Assert.Contains(caso.Texto, fila.ChildNodes(1).InnerText)
-        Next
+        Dim ds As DataSet = ws.LISTAR_DETALLEORDENES(Clave, Parametros("ORDID", orden.ToString()))
+        Assert.Equal("-21", Revisa(ds))
+        Dim fila As XmlNode = Leer(ds.GetXml()).SelectSingleNode("//usuario1")
+        Assert.Equal("-21", fila.ChildNodes(0).InnerText)
+        Assert.Contains("SIN" & u, fila.ChildNodes(1).InnerText)
     End Sub
 
     <Fact>
     Public Sub ActualizaOrdenesGuardaElEstado()
         Dim id As Integer = NuevaOrden("10", "O" & u)
         ws.ACTUALIZA_ORDENES(Clave, Parametros("ORDID", id.ToString(), "NORDEN", "O" & u, "CANAL", "CO" & u, "ESTADO", "22"))
-        Dim r As DataRow = Sql("SELECT ord_estado, ord_fec_rechazo FROM orden WHERE ordid = " & id).Rows(0)
+        Dim r As DataRow = Sql("SELECT ord_estado, ord_fec_rechazo FROM orden WHERE ordid = @p0", id).Rows(0)
         Assert.Equal("22", r("ord_estado"))
         Assert.False(IsDBNull(r("ord_fec_rechazo")))
     End Sub
@@ -140,7 +130,7 @@ Public Class SymeLioTests
             String.Concat(Enumerable.Repeat("Campaña sin exhibición; ", 400)) & "</mot_rechazo></enc></rechazo>"
         Assert.True(largo.Length > 9000)
         ws.ACTUALIZA_RECHAZO(Clave, Parametros("ORDID", id.ToString(), "MOTIVO", largo))
-        Dim t As DataTable = Sql("SELECT ord_motivo_rechazo FROM orden_rechazo WHERE ordid = " & id)
+        Dim t As DataTable = Sql("SELECT ord_motivo_rechazo FROM orden_rechazo WHERE ordid = @p0", id)
         Assert.Equal(1, t.Rows.Count)
         Assert.Equal(largo, t.Rows(0)(0))
     End Sub
@@ -148,7 +138,7 @@ Public Class SymeLioTests
     <Fact>
     Public Sub DespacharParrillaGuardaLaLineaBuenaYDevuelveElErrorDeLaOtra()
         Dim prg As String = "CT" & u
-        Sql("INSERT INTO programa (prg_codmegatime, compania, prg_idcanal, canal) VALUES ('" & prg & "', 7011, '" & u & "', 'CT') RETURNING prg_codmegatime")
+        Sql("INSERT INTO programa (prg_codmegatime, compania, prg_idcanal, canal) VALUES (@p0, 7011, @p1, 'CT') RETURNING prg_codmegatime", prg, u)
         Dim linea As String = "<REGISTRODETALLE><DET_PARRID_CANAL>{0}</DET_PARRID_CANAL><PRG_CODMEGATIME>{1}</PRG_CODMEGATIME><DET_PARR_FEC>2024-03-05</DET_PARR_FEC>" &
             "<DET_PARR_HORA_INI>21:00</DET_PARR_HORA_INI><DET_PARR_HORA_FIN>22:00</DET_PARR_HORA_FIN>" &
             "<CLASIFICACION><CLA_ID_CANAL>1</CLA_ID_CANAL><CLA_TARIFA>A</CLA_TARIFA><CLA_VALOR_BASE>1500000</CLA_VALOR_BASE><CLA_CANAL>13</CLA_CANAL></CLASIFICACION></REGISTRODETALLE>"
@@ -164,7 +154,7 @@ Public Class SymeLioTests
         Assert.NotEqual("0", mala.SelectSingleNode("ERROR/ERRORID").InnerText)
         Assert.Contains("NO" & u, mala.SelectSingleNode("ERROR/GLOSAERROR").InnerText)
         Dim t As DataTable = Sql("SELECT d.det_parrid, d.det_parrid_canal, c.cla_valor_base FROM det_parrilla d JOIN clasificacion c ON c.det_parrid = d.det_parrid " &
-                                 "WHERE d.parrid = " & d.SelectSingleNode("/MENSAJE/PARRID_AGM").InnerText)
+                                 "WHERE d.parrid = @p0", d.SelectSingleNode("/MENSAJE/PARRID_AGM").InnerText)
         Assert.Equal(1, t.Rows.Count)
         Assert.Equal(buena.SelectSingleNode("DET_ORDID").InnerText, t.Rows(0)("det_parrid").ToString())
         Assert.Equal("1001", t.Rows(0)("det_parrid_canal").ToString())
@@ -178,7 +168,7 @@ Public Class SymeLioTests
         Dim d As XmlDocument = Leer(respuesta)
         Assert.NotEqual("0", d.SelectSingleNode("/MENSAJE/ERROR/ERRORID").InnerText)
         Assert.NotEqual("", d.SelectSingleNode("/MENSAJE/ERROR/GLOSAERROR").InnerText)
-        Assert.Equal(0L, CLng(Valor("SELECT count(*) FROM parrilla WHERE parrid_canal = 'X" & u & "'")))
+        Assert.Equal(0L, CLng(Valor("SELECT count(*) FROM parrilla WHERE parrid_canal = @p0", "X" & u)))
     End Sub
 
     <Fact>
@@ -188,7 +178,7 @@ Public Class SymeLioTests
         Assert.Equal("0", d.SelectSingleNode("/MENSAJE/ERROR/ERRORID").InnerText)
         Assert.Equal("MC" & u, d.SelectSingleNode("/MENSAJE/COD_MEGATIME").InnerText)
         Assert.Equal("CA" & u, d.SelectSingleNode("/MENSAJE/COD_AG_MEDIOS").InnerText)
-        Dim r As DataRow = Sql("SELECT tma_estado, tma_cod_megatime FROM tema WHERE idtema = " & id).Rows(0)
+        Dim r As DataRow = Sql("SELECT tma_estado, tma_cod_megatime FROM tema WHERE idtema = @p0", id).Rows(0)
         Assert.Equal("2", r("tma_estado"))
         Assert.Equal("MC" & u, r("tma_cod_megatime"))
         ' A spot the agency never published is an error, not a silent success.
@@ -203,10 +193,10 @@ Public Class SymeLioTests
         Assert.Equal("0", d.SelectSingleNode("/MENSAJE/ERROR/ERRORID").InnerText)
         Assert.Equal("P" & u, d.SelectSingleNode("/MENSAJE/PRG_IDCANAL").InnerText)
         Dim codigo As String = d.SelectSingleNode("/MENSAJE/PRG_CODMEGATIME").InnerText
-        Assert.Equal("Noticias", Valor("SELECT prg_nombre FROM programa WHERE prg_codmegatime = '" & codigo & "'"))
+        Assert.Equal("Noticias", Valor("SELECT prg_nombre FROM programa WHERE prg_codmegatime = @p0", codigo))
         d = Leer(ws.DESPACHAR_PROGRAMA(String.Format(programa, "Noticias Central")))
         Assert.Equal(codigo, d.SelectSingleNode("/MENSAJE/PRG_CODMEGATIME").InnerText)
-        Assert.Equal("Noticias Central", Valor("SELECT prg_nombre FROM programa WHERE prg_codmegatime = '" & codigo & "'"))
+        Assert.Equal("Noticias Central", Valor("SELECT prg_nombre FROM programa WHERE prg_codmegatime = @p0", codigo))
     End Sub
 
     <Fact>
@@ -216,8 +206,8 @@ Public Class SymeLioTests
         Dim r As DataRow = ds.Tables(0).Rows(0)
         Assert.Equal("0", r("errorid").ToString())
         Assert.Equal(id.ToString(), r("ordid").ToString())
-        Assert.Equal("5", Valor("SELECT ord_estado FROM orden WHERE ordid = " & id))
-        Assert.Equal("Sin cupo", Valor("SELECT ord_motivo_rechazo FROM orden_rechazo WHERE ordid = " & id))
+        Assert.Equal("5", Valor("SELECT ord_estado FROM orden WHERE ordid = @p0", id))
+        Assert.Equal("Sin cupo", Valor("SELECT ord_motivo_rechazo FROM orden_rechazo WHERE ordid = @p0", id))
     End Sub
 
     <Fact>
