@@ -165,19 +165,7 @@ Public Class rss
                     End If
                     sMensaje = sMensaje & String.Format("Debe revisar la exhibición de los programas antes descritos y generar un Anula/Reemplaza.")
 
-                Case "5", "21", "22", "23"
-
-                    sql = String.Format("select ord_motivo_rechazo from orden_rechazo where ordid ={0}", ordenid)
-                    datos = loConex.executeQuery(sql, baseintermedia)
-                    If datos.Tables.Count() <> 0 Then
-                        For Each detalle As DataRow In datos.Tables(0).Rows
-                            sAviso = detalle("ord_motivo_rechazo").ToString
-                            sMensaje = sMensaje & TranslateMotivoRechazo.GetMotivoRechazo(sAviso) & "<br><br>"
-                        Next
-                    End If
-
-                Case "24"
-
+                Case "5", "21", "22", "23", "24"
 
                     sql = String.Format("select ord_motivo_rechazo from orden_rechazo where ordid ={0}", ordenid)
                     datos = loConex.executeQuery(sql, baseintermedia)

@@ -2,17 +2,8 @@ Imports System.Xml
 
 ' 009_BRARETIX Libreria: the helpers that need no service.
 Public Class BraretixLibreriaTests
+    Inherits LibreriaCompartidaTests(Of BRARETIX.Libreria)
     Private ReadOnly Libr As New BRARETIX.Libreria()
-
-    Private Shared Function Doc(ByVal xml As String) As XmlDataDocument
-        Dim d As New XmlDataDocument()
-        d.LoadXml(xml)
-        Return d
-    End Function
-
-    Private Shared Function Textos(ByVal d As XmlNode, ByVal nombre As String) As String
-        Return String.Join("|", d.SelectNodes("//" & nombre).Cast(Of XmlNode).Select(Function(n) n.InnerText))
-    End Function
 
     ' Amounts arrive with a dot as decimal point; the pages run in es-CL.
     <Theory>
@@ -31,18 +22,6 @@ Public Class BraretixLibreriaTests
         End Using
     End Sub
 
-    ' Dates are dd/MM/yyyy as the es-CL pages read them.
-    <Theory>
-    <InlineData("31/12/2005", True)>
-    <InlineData("12/31/2005", False)>
-    <InlineData("1/1/2005", False)>
-    <InlineData("aa/12/2005", False)>
-    Public Sub ValidarFecha(ByVal fecha As String, ByVal esperado As Boolean)
-        Using New Cultura()
-            Assert.Equal(esperado, Libr.ValidarFecha(fecha))
-        End Using
-    End Sub
-
     <Fact>
     Public Sub CambioDeBase()
         Assert.Equal("FF", Libr.Dec2Any(255, 16))
@@ -57,17 +36,9 @@ Public Class BraretixLibreriaTests
     End Sub
 
     <Fact>
-    Public Sub RutRellenoYMontosEnXml()
-        Dim d = Doc("<r><rut>123456785</rut><x><rut>19</rut></x><n>42</n></r>")
-        Assert.Equal("0", Libr.FormatearRUTXML(d, "rut"))
-        Assert.Equal("12.345.678-5|1-9", Textos(d, "rut"))
-        Assert.Equal("-1", Libr.FormatearRUTXML(Doc("<r><rut/></r>"), "rut"))
-        Assert.Equal("0", Libr.FormatoCampoXML(d, "n", 5, "0", "D"))
-        Libr.FormatoCampoXML(d, "n", 7, "*", "I")
-        Libr.FormatoCampoXML(d, "n", 9, "#", "X")
-        Assert.Equal("00042**", Textos(d, "n"))
+    Public Sub MontosEnXml()
         Using New Cultura() ' es-CL pages
-            d = Doc("<r><m>1234567</m><m>0</m></r>")
+            Dim d = Doc("<r><m>1234567</m><m>0</m></r>")
             Assert.Equal("0", Libr.FormatearMontoXML(d, "m"))
             Assert.Equal("1.234.567|0", Textos(d, "m"))
         End Using
@@ -88,39 +59,6 @@ Public Class BraretixLibreriaTests
             Assert.Equal(-1, Libr.FormatearMonedaXML(d, "m"))
             Assert.Equal("$ 5|1,234.5", Textos(d, "m"))
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub LecturaDeXml()
-        Dim ds = Libr.ComponeMensajeError("texto", "s", "t", "w", "m", "7")
-        Assert.Equal("texto", Libr.GetParametroXMLDs(ds, "gls_error"))
-        Assert.Equal("", Libr.GetParametroXMLDs(ds, "nada"))
-        Assert.Equal("-1", Libr.GetParametroXMLDs(Nothing, "gls_error"))
-        Assert.Equal("b", Libr.GetParametroXMLString("<r><x><a>b</a></x></r>", "a"))
-        Assert.Equal("-1", Libr.GetParametroXMLString("no es xml", "a"))
-        Dim sesion As New DataSet()
-        sesion.ReadXml(New IO.StringReader("<d><usuario1><ctxID>A</ctxID><ctx_valor>1</ctx_valor></usuario1>" &
-                                           "<usuario1><ctxID>B</ctxID><ctx_valor>2</ctx_valor></usuario1></d>"))
-        Assert.Equal("2", Libr.RecuperarVariableSesion(sesion, "B"))
-        Assert.Equal("", Libr.RecuperarVariableSesion(sesion, "C"))
-        Assert.True(Libr.VerificaContexto(sesion))
-        Assert.False(Libr.VerificaContexto(ds))
-    End Sub
-
-    <Fact>
-    Public Sub ErrorCompuestoSeLeeConRevisaErrores()
-        Dim gls = "", src = "", ws = "", met = "", num = ""
-        Dim ds = Libr.ComponeMensajeError("falla", "origen", "destino", "servicio", "metodo", "-7")
-        Assert.Equal("-7", Libr.RevisaErrores(ds, gls, src, ws, met, num))
-        Assert.Equal("falla|origen|servicio|metodo|", String.Join("|", gls, src, ws, met, num))
-        Try
-            Throw New InvalidOperationException("se cayó")
-        Catch ex As Exception
-            ds = Libr.ComponeMensajeError(ex, "Com_Libreria", "Prueba")
-        End Try
-        Assert.Equal("-2", Libr.RevisaErrores(ds, gls, src, ws, met, num))
-        Assert.Equal("se cayó|Com_Libreria|Prueba", String.Join("|", gls, ws, met))
-        Assert.Equal("ErrorCompuestoSeLeeConRevisaErrores", Libr.GetParametroXMLDs(ds, "tgt_error"))
     End Sub
 
     ' The error row is the first row of the first non-empty table that has cod_error.

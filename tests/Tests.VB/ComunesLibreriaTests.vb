@@ -3,13 +3,8 @@ Imports System.Xml
 
 ' 007_COMUNES Libreria: the helpers that need no service.
 Public Class ComunesLibreriaTests
+    Inherits LibreriaCompartidaTests(Of COMUNES.Libreria)
     Private ReadOnly Libr As New COMUNES.Libreria()
-
-    Private Shared Function Doc(ByVal xml As String) As XmlDataDocument
-        Dim d As New XmlDataDocument()
-        d.LoadXml(xml)
-        Return d
-    End Function
 
     ' FormatearItem dispatches to each formatter; the pages run in es-CL.
     <Theory>
@@ -47,18 +42,6 @@ Public Class ComunesLibreriaTests
         End Using
     End Sub
 
-    ' Dates are dd/MM/yyyy as the es-CL pages read them.
-    <Theory>
-    <InlineData("31/12/2005", True)>
-    <InlineData("12/31/2005", False)>
-    <InlineData("1/1/2005", False)>
-    <InlineData("aa/12/2005", False)>
-    Public Sub ValidarFecha(ByVal fecha As String, ByVal esperado As Boolean)
-        Using New Cultura()
-            Assert.Equal(esperado, Libr.ValidarFecha(fecha))
-        End Using
-    End Sub
-
     <Fact>
     Public Sub CambioDeBase()
         Assert.Equal("21I3V9", Libr.Dec2Any(123456789, 36))
@@ -73,24 +56,11 @@ Public Class ComunesLibreriaTests
     End Sub
 
     <Fact>
-    Public Sub RutYRellenoEnXml()
-        Dim d = Doc("<r><rut>123456785</rut><x><rut>19</rut></x><n>42</n></r>")
-        Assert.Equal("0", Libr.FormatearRUTXML(d, "rut"))
-        Assert.Equal("12.345.678-5|1-9", String.Join("|", d.SelectNodes("//rut").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
-        Assert.Equal("-1", Libr.FormatearRUTXML(Doc("<r><rut/></r>"), "rut"))
-        Assert.Equal("0", Libr.FormatoCampoXML(d, "n", 5, "0", "D"))
-        Assert.Equal("00042", d.SelectSingleNode("//n").InnerText)
-        Libr.FormatoCampoXML(d, "n", 7, "*", "I")
-        Libr.FormatoCampoXML(d, "n", 9, "#", "X")
-        Assert.Equal("00042**", d.SelectSingleNode("//n").InnerText)
-    End Sub
-
-    <Fact>
     Public Sub MontosYFechasEnXml()
         Using New Cultura() ' node text is en-US; output follows the es-CL pages
             Dim d = Doc("<r><m>1234567</m><m>1234.5</m></r>")
             Assert.Equal("0", Libr.FormatearMontoXML(d, "m", "MONTO"))
-            Assert.Equal("1.234.567|1.235", String.Join("|", d.SelectNodes("//m").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
+            Assert.Equal("1.234.567|1.235", Textos(d, "m"))
             d = Doc("<r><m>5</m><m>abc</m></r>")
             Assert.Equal("-1", Libr.FormatearMontoXML(d, "m"))
             Assert.Equal(5D.ToString("C", New CultureInfo("es-CO")), d.SelectSingleNode("//m").InnerText)
@@ -101,7 +71,7 @@ Public Class ComunesLibreriaTests
         End Using
         Dim f = Doc("<r><f>20020102</f><f>0</f><f/></r>")
         Assert.Equal("0", Libr.FormatearFechaXML(f, "f", "-"))
-        Assert.Equal("02-01-2002||", String.Join("|", f.SelectNodes("//f").Cast(Of XmlNode).Select(Function(n) n.InnerText)))
+        Assert.Equal("02-01-2002||", Textos(f, "f"))
         Assert.Equal("-1", Libr.FormatearFechaXML(Doc("<r><f>x</f></r>"), "f", "/"))
         Dim g As New XmlDocument()
         g.LoadXml("<r><f>20020102</f><f>x</f></r>")
@@ -110,14 +80,7 @@ Public Class ComunesLibreriaTests
     End Sub
 
     <Fact>
-    Public Sub LecturaYArmadoDeXml()
-        Dim ds = Libr.ComponeMensajeError("texto", "s", "t", "w", "m", "7")
-        Assert.Equal("texto", Libr.GetParametroXMLDs(ds, "gls_error"))
-        Assert.Equal("", Libr.GetParametroXMLDs(ds, "nada"))
-        Assert.Equal("-1", Libr.GetParametroXMLDs(Nothing, "gls_error"))
-        Assert.Equal("b", Libr.GetParametroXMLString("<r><x><a>b</a></x></r>", "a"))
-        Assert.Equal("-1", Libr.GetParametroXMLString("no es xml", "a"))
-
+    Public Sub ArmadoDeXml()
         Dim x As New XmlDocument()
         Libr.CreaRootXML(x, "raiz")
         Libr.AgregaElementoSinTexto(x, "/raiz", "vacio")
@@ -133,22 +96,16 @@ Public Class ComunesLibreriaTests
     Public Sub VariablesDeSesion()
         Dim ds As New DataSet()
         ds.ReadXml(New IO.StringReader("<d><usuario1><ctxID>A</ctxID><ctx_valor>1</ctx_valor></usuario1>" &
-            "<usuario1><ctxID>B</ctxID><ctx_valor>2</ctx_valor></usuario1><usuario2><parID>P</parID><par_valor>9</par_valor></usuario2></d>"))
-        Assert.Equal("2", Libr.RecuperarVariableSesion(ds, "B"))
-        Assert.Equal("", Libr.RecuperarVariableSesion(ds, "C"))
+            "<usuario2><parID>P</parID><par_valor>9</par_valor></usuario2></d>"))
         Assert.Equal("", Libr.RecuperarVariableSesion(ds, "o'k"))
         Assert.Equal("9", Libr.RecuperarParametro(ds, "P"))
-        Assert.True(Libr.VerificaContexto(ds))
-        Assert.False(Libr.VerificaContexto(New DataSet()))
     End Sub
 
     <Fact>
-    Public Sub ErrorCompuestoSeLeeConRevisaErrores()
+    Public Sub ErroresLeeElCodigoCompuesto()
         Dim gls = "", src = "", ws = "", met = "", num = ""
-        Dim ds = Libr.ComponeMensajeError("falla", "origen", "destino", "servicio", "metodo", "-7")
-        Assert.Equal("-7", Libr.RevisaErrores(ds, gls, src, ws, met, num))
-        Assert.Equal("falla|origen|servicio|metodo|", String.Join("|", gls, src, ws, met, num))
         Assert.Equal("-2", Libr.RevisaErrores(Libr.ComponeMensajeError("g", "s", "t", "w", "m"), gls, src, ws, met, num))
+        Dim ds = Libr.ComponeMensajeError("falla", "origen", "destino", "servicio", "metodo", "-7")
         Assert.Equal(-7, New COMUNES.TBIL.Errores().RevisarErrores(ds, Nothing, Nothing, "", "", True, False))
     End Sub
 
@@ -163,19 +120,5 @@ Public Class ComunesLibreriaTests
         Assert.Equal(0, New COMUNES.TBIL.Errores().RevisarErrores(ok, Nothing, Nothing, "", "", True, False))
         Assert.Equal("-2", Libr.RevisaErrores(Nothing, gls, src, ws, met, num))
         Assert.Equal("RevisaErrores", met)
-    End Sub
-
-    <Fact>
-    Public Sub ErrorDesdeExcepcion()
-        Dim ds As DataSet
-        Try
-            Throw New InvalidOperationException("se cayó")
-        Catch ex As Exception
-            ds = Libr.ComponeMensajeError(ex, "Com_Libreria", "Prueba")
-        End Try
-        Dim gls = "", src = "", ws = "", met = "", num = ""
-        Assert.Equal("-2", Libr.RevisaErrores(ds, gls, src, ws, met, num))
-        Assert.Equal("se cayó|Com_Libreria|Prueba", String.Join("|", gls, ws, met))
-        Assert.Equal("ErrorDesdeExcepcion", Libr.GetParametroXMLDs(ds, "tgt_error"))
     End Sub
 End Class
