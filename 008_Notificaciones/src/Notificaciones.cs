@@ -62,8 +62,8 @@ namespace Notificaciones
             {
                 try
                 {
-                    SmtpClient smtp = new SmtpClient();
-                    smtp.Send(message);
+                    using (SmtpClient smtp = new SmtpClient())
+                        smtp.Send(message);
                 }
                 catch (Exception error)
                 {
@@ -74,7 +74,7 @@ namespace Notificaciones
             }
             finally
             {
-
+                message.Dispose();
             }
         }
         #endregion

@@ -41,6 +41,7 @@ Module Funciones
             Error_conexion = "NO"
             Dim resultado As String = ""
 
+            param.Limpiar()
             dsInitiative = ServIni.LISTAR_AVISOS(strKeyConn, param.GeneraDocXML("parametros"))
 
             If objLib.RevisaErrores(dsInitiative, GlsError, SrcError, WsError, MetError, NumError) = 0 Then

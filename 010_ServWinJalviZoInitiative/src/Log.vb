@@ -13,7 +13,7 @@ Public Class Log
                 ' One file per day, opened in append mode. The last four characters are dropped
                 ' and the date is inserted before the extension, so "envio.log" becomes "envio" +
                 ' yyyyMMdd + ".log".
-                File = New StreamWriter(Archivolog.Remove(Archivolog.Length - 4, 4) & Format(Now(), "yyyyMMdd").ToString & "." & Archivolog.Split(".")(1), True)
+                File = New StreamWriter(Archivolog.Remove(Archivolog.Length - 4, 4) & Format(Now(), "yyyyMMdd").ToString & Path.GetExtension(Archivolog), True)
                 Try
                     File.WriteLine("-----------------------------------------------------------------------------------------")
                     File.WriteLine("Fecha Hora  :   " & Now.ToString)

@@ -74,10 +74,11 @@ Public Class Procesos
             ' Notices are extracted before orders, one after the other.
             Funciones.GenerarExtraccionAvisos()
             Funciones.GenerarExtraccionOrdenes()
-            Temporizador.Enabled = True
         Catch ex As Exception
             ' Two "|"-separated fields and two values, so MarcaLog writes one line for each.
             objLog.MarcaLog("Error General|Error Stack", ex.Message & "|" & ex.StackTrace)
+        Finally
+            Temporizador.Enabled = True
         End Try
     End Sub
 

@@ -85,6 +85,17 @@ Public Class ServWinTests
         Assert.StartsWith("<rechazo><enc><ord_nro>O25-" & u & "</ord_nro><cod_rechazo>25</cod_rechazo>", fila(o25)("motivo"))
     End Sub
 
+    ' A tick that fails (here an interval setting that is no number) leaves the timer running.
+    <Fact>
+    Public Sub UnTicQueFallaDejaElTemporizadorEnMarcha()
+        Dim servicio As New ServWinJalviZoInitiative.Procesos With {.gSegundosMonitorear = "cinco"}
+        Dim temporizador As New System.Timers.Timer(3600000)
+        GetType(ServWinJalviZoInitiative.Procesos).GetProperty("Temporizador", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(servicio, temporizador)
+        GetType(ServWinJalviZoInitiative.Procesos).GetMethod("Temporizador_Elapsed", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(servicio, {Nothing, Nothing})
+        Assert.True(temporizador.Enabled)
+        temporizador.Stop()
+    End Sub
+
     ' The state of a rejected order: the lowest of the codes 20-24 in the agencies' answer, 24 when
     ' it holds none of them.
     <Theory>
