@@ -282,8 +282,7 @@ $$;
 -- PublicarDetalleOrdenes: <DETALLE><ORDID/><TMA_COD_MEGATIME/><PRG_CODMEGATIME/><DET_ORDIDAGM/>
 -- <DET_ORD_FEC>2024/3/5</DET_ORD_FEC><DET_ORD_HORARIO>21:30:0</DET_ORD_HORARIO><DET_ORD_TARIFA/>
 -- <DET_ORD_VALOR/><DET_ORD_UBICACION/><DET_PARRID_CANAL/></DETALLE>. A line that cannot be
--- stored raises an error (the caller's SOAP fault), since nobody reads the answer; iddb is the
--- line's DET_ORDID.
+-- stored raises an error (the caller's SOAP fault); iddb is the line's DET_ORDID.
 CREATE FUNCTION biztvscc_publicardetalleordenes(strxmldatos text)
 RETURNS TABLE (iddb integer, mensaje text, status integer)
 LANGUAGE plpgsql AS $$

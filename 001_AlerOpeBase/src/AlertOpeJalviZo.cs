@@ -126,6 +126,7 @@ namespace AlerOpeBase
             {
                 SqlDataAdapter adapter = new SqlDataAdapter();
                 adapter.SelectCommand = new SqlCommand(sp, connection);
+                adapter.SelectCommand.CommandType = CommandType.StoredProcedure;
                 adapter.Fill(dataSet);
                 dataSet2 = dataSet;
             }
@@ -137,6 +138,7 @@ namespace AlerOpeBase
         {
             SqlConnection connection = new SqlConnection(WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot").ConnectionStrings.ConnectionStrings["AccesoIMGlobal"].ConnectionString);
             SqlCommand command = new SqlCommand(sp, connection);
+            command.CommandType = CommandType.StoredProcedure;
             bool flag1;
             try
             {

@@ -58,11 +58,13 @@ Public Class Coneccion
         myDataAdapter.SelectCommand.Connection = myConnection
         ' The first result set becomes table "Datos"; if the procedure returns more, they are
         ' added as "Datos1", "Datos2" and so on, so callers read them by those names or by index.
-        myDataAdapter.Fill(myDataset, "Datos")
-
         ' Fill leaves a connection it did not open itself still open, so this Close is needed
-        ' after the explicit Open.
-        myConnection.Close()
+        ' after the explicit Open, also when the procedure fails.
+        Try
+            myDataAdapter.Fill(myDataset, "Datos")
+        Finally
+            myConnection.Close()
+        End Try
         Return myDataset
     End Function
 
@@ -89,9 +91,11 @@ Public Class Coneccion
         myDataAdapter.SelectCommand.Connection = myConnection
         ' As with executeSPDatos, each result set of the query is loaded as "Datos", "Datos1" and
         ' so on.
-        myDataAdapter.Fill(myDataset, "Datos")
-
-        myConnection.Close()
+        Try
+            myDataAdapter.Fill(myDataset, "Datos")
+        Finally
+            myConnection.Close()
+        End Try
         Return myDataset
     End Function
 End Class

@@ -20,6 +20,7 @@ Public Class Service
     Public Function PublicarOrdenes(ByVal orden As orden) As Resultado
 
         Dim Respuesta As New Resultado
+        Dim RechazoDetalle As Resultado = Nothing
         Param.Limpiar()
         Param.Agregar("AGNID", orden.Agencia.AGNID)
         Param.Agregar("ORD_ESTADO", orden.ORD_ESTADO)
@@ -60,7 +61,8 @@ Public Class Service
                 For i As Integer = 0 To orden.Detalles.Count - 1
                     If Not IsNothing(orden.Detalles(i)) Then
                         orden.Detalles(i).ORDID = Respuesta.ID
-                        PublicarDetalleOrdenes(orden.Detalles(i))
+                        Dim RespuestaDetalle As Resultado = PublicarDetalleOrdenes(orden.Detalles(i))
+                        If RespuestaDetalle.Estado = 1 Then RechazoDetalle = RespuestaDetalle
                     End If
                 Next
             End If
@@ -71,12 +73,16 @@ Public Class Service
         Respuesta.ID = CLng(ds.Tables(0).Rows(0)("IDDB"))
         Respuesta.DESCRIPCION = CStr(ds.Tables(0).Rows(0)("mensaje"))
         Respuesta.Estado = CInt(ds.Tables(0).Rows(0)("status"))
-
+        ' A refused detail line is reported with the order's ID.
+        If Not RechazoDetalle Is Nothing Then
+            Respuesta.DESCRIPCION = RechazoDetalle.DESCRIPCION
+            Respuesta.Estado = RechazoDetalle.Estado
+        End If
 
         Return Respuesta
 
     End Function
-    Public Sub PublicarDetalleOrdenes(ByVal detalle As DetalleOrden)
+    Public Function PublicarDetalleOrdenes(ByVal detalle As DetalleOrden) As Resultado
         Dim Respuesta As New Resultado
 
         Param.Limpiar()
@@ -94,7 +100,11 @@ Public Class Service
         Param.Agregar("DET_PARRID_CANAL", detalle.DET_PARRID_CANAL)
 
         Dim ds As DataSet = CType(objconn.executeSPDatos("biztvscc_publicarDetalleOrdenes", Param.GeneraDocXML("DETALLE"), strconn), DataSet)
-    End Sub
+        Respuesta.ID = CLng(ds.Tables(0).Rows(0)("IDDB"))
+        Respuesta.DESCRIPCION = CStr(ds.Tables(0).Rows(0)("mensaje"))
+        Respuesta.Estado = CInt(ds.Tables(0).Rows(0)("status"))
+        Return Respuesta
+    End Function
 
 
     <WebMethod()> _

@@ -63,6 +63,7 @@ Public Class Service
     <WebMethod()> _
     Public Function PublicarOrdenes(ByVal orden As orden) As Resultado
         Dim result As New Resultado
+        Dim rechazoDetalle As Resultado = Nothing
         Param.Limpiar()
         Param.Agregar("AGNID", CStr(orden.Agencia.AGNID))
         Param.Agregar("ORD_ESTADO", orden.ORD_ESTADO)
@@ -101,7 +102,8 @@ Public Class Service
                 For i As Integer = 0 To orden.Detalles.Count - 1
                     If Not IsNothing(orden.Detalles(i)) Then
                         orden.Detalles(i).ORDID = result.ID
-                        PublicarDetalleOrdenes(orden.Detalles(i))
+                        Dim resultDetalle As Resultado = PublicarDetalleOrdenes(orden.Detalles(i))
+                        If resultDetalle.Estado = 1 Then rechazoDetalle = resultDetalle
                     End If
                 Next
             End If
@@ -109,6 +111,11 @@ Public Class Service
         result.ID = res.Tables(0).Rows(0).Item("IDDB")
         result.DESCRIPCION = res.Tables(0).Rows(0).Item("mensaje")
         result.Estado = res.Tables(0).Rows(0).Item("status")
+        ' A refused detail line is reported with the order's ID.
+        If Not rechazoDetalle Is Nothing Then
+            result.DESCRIPCION = rechazoDetalle.DESCRIPCION
+            result.Estado = rechazoDetalle.Estado
+        End If
         Return result
     End Function
 
@@ -123,7 +130,7 @@ Public Class Service
         Return res
     End Function
 
-    Public Sub PublicarDetalleOrdenes(ByVal detalle As DetalleOrden)
+    Public Function PublicarDetalleOrdenes(ByVal detalle As DetalleOrden) As Resultado
         Dim result As New Resultado
         Param.Limpiar()
         Param.Agregar("ORDID", CStr(detalle.ORDID))
@@ -137,7 +144,11 @@ Public Class Service
         Param.Agregar("DET_ORD_UBICACION", CStr(detalle.DET_ORD_UBICACION))
         Param.Agregar("DET_PARRID_CANAL", detalle.DET_PARRID_CANAL)
         Dim res As DataSet = objconn.executeSPDatos("biztvscc_publicarDetalleOrdenes", Param.GeneraDocXML("DETALLE"), strconn)
-    End Sub
+        result.ID = res.Tables(0).Rows(0).Item("IDDB")
+        result.DESCRIPCION = res.Tables(0).Rows(0).Item("mensaje")
+        result.Estado = res.Tables(0).Rows(0).Item("status")
+        Return result
+    End Function
 
 
     <WebMethod()> _

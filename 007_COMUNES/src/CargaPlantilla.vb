@@ -255,8 +255,10 @@ Public Class CargaPlantilla
 
             myFile = File.OpenText(FilePath)
 
-            ' Each branch reads every remaining line. A line whose record type matches no case is
-            ' recorded as an error and loading goes on.
+            ' Each branch reads every remaining line; blank lines are skipped. A line whose record
+            ' type matches no case is recorded as an error and loading goes on. A line that throws
+            ' is recorded as an error and ends loading; the file is closed either way.
+            Try
             Select Case OrganizacionPlantilla
                 Case "E"
                     'Creo el datatable con las claves foraneas y relaciones
@@ -264,9 +266,6 @@ Public Class CargaPlantilla
 
                     Contador = 1
 
-                    ' VB compares a String to Nothing as if it were "", so this loop stops at the
-                    ' first empty line as well as at end of file. Lines after a blank line are
-                    ' never read. The same holds for every loop below.
                     Do
                         EncabezadoEscribir = myFile.ReadLine()
                         If Not EncabezadoEscribir = Nothing Then
@@ -296,7 +295,7 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not EncabezadoEscribir = Nothing
+                    Loop While Not EncabezadoEscribir Is Nothing
                 Case "D"
                     CreaClavesYRelaciones(OrganizacionPlantilla, datasetdatosfijos, , ClaveForaneaDet)
                     Contador = 1
@@ -328,7 +327,7 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not DetalleEscribir = Nothing
+                    Loop While Not DetalleEscribir Is Nothing
 
                 Case "HDT", "HD"
                     ' HDT and HD load like D.
@@ -366,7 +365,7 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not DetalleEscribir = Nothing
+                    Loop While Not DetalleEscribir Is Nothing
                 Case "S"
                     'Creo el datatable con las claves foraneas y relaciones
                     CreaClavesYRelaciones(OrganizacionPlantilla, datasetdatosfijos, , , ClaveForaneaSubDet)
@@ -401,7 +400,7 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not SubDetalleEscribir = Nothing
+                    Loop While Not SubDetalleEscribir Is Nothing
                 Case "ED"
                     'Creo el datatable con las claves foraneas y relaciones
                     CreaClavesYRelaciones(OrganizacionPlantilla, datasetdatosfijos, ClaveForaneaEnc, ClaveForaneaDet)
@@ -416,17 +415,17 @@ Public Class CargaPlantilla
                                         Case TipoEnc
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsEncabezado, FinTipReg, IniTipReg)
                                             ' The parent key is read from the last row in
-                                            ' Plantilla1. That is the header just read only if
-                                            ' ConfirmaCondicional accepted it. Detail lines that
-                                            ' come before any header get parent 0.
-                                            EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
+                                            ' Plantilla1, if there is one. That is the header just
+                                            ' read only if ConfirmaCondicional accepted it. Detail
+                                            ' lines that come before any header get parent 0.
+                                            If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
                                         Case TipoDet
                                             'Carga Detalle
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", DetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg, ClaveForaneaEnc, EncabezadoPadre)
                                             ' DetalleHijo is the key of the last detail row and
                                             ' links the subdetail lines that follow. Subdetails
                                             ' that come before any detail get 0.
-                                            DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
+                                            If datasetdatosfijos.Tables("Plantilla3").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
 
                                         Case Else
                                             'Tipo de Registro No Coincide
@@ -438,10 +437,10 @@ Public Class CargaPlantilla
                                     Select Case StrArea
                                         Case TipoEnc
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla1", datasetdatosfijos, DsEncabezado, TextoSplitEncDet)
-                                            EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
+                                            If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
                                         Case TipoDet
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla3", datasetdatosfijos, DsDetalle, TextoSplitEncDet, ClaveForaneaEnc, EncabezadoPadre)
-                                            DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
+                                            If datasetdatosfijos.Tables("Plantilla3").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case Else
                                             'Tipo de Registro No Coincide
                                             AgregarError(DsErrores, Contador, "Tipo de Registro", StrArea, "El Tipo de Registro no coincide con la plantilla")
@@ -451,7 +450,7 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not DetalleEscribir = Nothing
+                    Loop While Not DetalleEscribir Is Nothing
 
                 Case "EDS"
                     CreaClavesYRelaciones(OrganizacionPlantilla, datasetdatosfijos, ClaveForaneaEnc, ClaveForaneaDet, ClaveForaneaSubDet)
@@ -466,11 +465,11 @@ Public Class CargaPlantilla
                                     Select Case StrArea
                                         Case TipoEnc
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsEncabezado, FinTipReg, IniTipReg)
-                                            EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
+                                            If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
                                         Case TipoDet
                                             'Carga Detalle
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", DetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg, ClaveForaneaEnc, EncabezadoPadre)
-                                            DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
+                                            If datasetdatosfijos.Tables("Plantilla3").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case TipoSubDet
                                             'Carga SubDetalle
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla5", DetalleEscribir, datasetdatosfijos, DsSubDetalle, FinTipReg, IniTipReg, ClaveForaneaDet, DetalleHijo)
@@ -484,10 +483,10 @@ Public Class CargaPlantilla
                                     Select Case StrArea
                                         Case TipoEnc
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla1", datasetdatosfijos, DsEncabezado, TextoSplitEncDet)
-                                            EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
+                                            If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
                                         Case TipoDet
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla3", datasetdatosfijos, DsDetalle, TextoSplitEncDet, ClaveForaneaEnc, EncabezadoPadre)
-                                            DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
+                                            If datasetdatosfijos.Tables("Plantilla3").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case TipoSubDet
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla5", datasetdatosfijos, DsSubDetalle, TextoSplitEncDet, ClaveForaneaDet, DetalleHijo)
 
@@ -499,7 +498,7 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not DetalleEscribir = Nothing
+                    Loop While Not DetalleEscribir Is Nothing
                 Case "DS"
                     'Creo el datatable con las claves foraneas y relaciones
                     CreaClavesYRelaciones(OrganizacionPlantilla, datasetdatosfijos, ClaveForaneaEnc, ClaveForaneaDet, ClaveForaneaSubDet)
@@ -518,7 +517,7 @@ Public Class CargaPlantilla
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", SubDetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg)
                                             ' In DS the detail key comes from Plantilla1, the top
                                             ' level.
-                                            DetalleHijo = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaDet).ToString
+                                            If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case TipoSubDet
                                             'Carga SubDetalle
                                             CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", SubDetalleEscribir, datasetdatosfijos, DsSubDetalle, FinTipReg, IniTipReg, ClaveForaneaDet, DetalleHijo)
@@ -534,7 +533,7 @@ Public Class CargaPlantilla
                                         Case TipoDet
                                             'Carga Detalle
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla1", datasetdatosfijos, DsDetalle, TextoSplitEncDet)
-                                            DetalleHijo = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaDet).ToString
+                                            If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case TipoSubDet
                                             'Carga SubDetalle
                                             CargarLineaDelimitado(ConID, Sesion, Contador, "Plantilla3", datasetdatosfijos, DsSubDetalle, TextoSplitEncDet, ClaveForaneaDet, DetalleHijo)
@@ -547,12 +546,15 @@ Public Class CargaPlantilla
                             End Select
                         End If
                         Contador = Contador + 1
-                    Loop While Not SubDetalleEscribir = Nothing
+                    Loop While Not SubDetalleEscribir Is Nothing
                 Case Else
                     'Respuesta invalida de la SQL
             End Select
-
-            myFile.Close()
+            Catch ex As Exception
+                AgregarError(DsErrores, Contador, "", "", ex.Message)
+            Finally
+                myFile.Close()
+            End Try
         End If
 
         Dim retorno As System.Xml.XmlDocument = New System.Xml.XmlDocument

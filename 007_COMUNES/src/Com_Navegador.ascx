@@ -1,2 +1,3 @@
 <%@ Control Inherits="COMUNES.Com_Navegador" %>
 <asp:Label id="lblStack" runat="server" />
+<asp:Label id="lblPostBack" runat="server" />

@@ -29,7 +29,7 @@ Public Class Com_Navegador
         _Servicio = Servicio
 
         Try
-            Dim lblPostBack As Label = CType(Page.FindControl("lblPostBack"), Label)
+            Dim lblPostBack As Label = CType(FindControl("lblPostBack"), Label)
             If objLib.VerificaContexto(DsUsuario) = True Then
                 lblStack.Text = objLib.RecuperarVariableSesion(DsUsuario, "StackNav")
             Else
@@ -50,7 +50,7 @@ Public Class Com_Navegador
 
         ' detección de postback
         Try
-            Dim lblPostBack As Label = CType(Page.FindControl("lblPostBack"), Label)
+            Dim lblPostBack As Label = CType(FindControl("lblPostBack"), Label)
 
             ' The first request sets the label to "si". The label value comes back on the next
             ' postback of the page, which then counts as a postback.
@@ -297,8 +297,6 @@ Public Class Parametros
     Public NumElementos As Integer
 
     Public Sub New()
-        ' NumElementos is refreshed only by Agregar. AgregarConAtributos and Limpiar leave it
-        ' stale.
         NumElementos = Arreglo.Count
     End Sub
 
@@ -309,6 +307,7 @@ Public Class Parametros
 
     Public Sub AgregarConAtributos(ByVal Nombre As String, ByVal Valor As String, ByVal ArregloAtrib As ArrayList)
         Arreglo.Add(New Elemento(Nombre, Valor, ArregloAtrib))
+        NumElementos = Arreglo.Count
     End Sub
 
     Public Function GeneraXML(ByVal root As String) As XmlDocument
@@ -448,6 +447,7 @@ Public Class Parametros
 
     Public Sub Limpiar()
         Arreglo.Clear()
+        NumElementos = Arreglo.Count
     End Sub
 
 End Class

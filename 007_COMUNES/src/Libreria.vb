@@ -725,7 +725,7 @@ Public Class Libreria
     ''' </summary>
     Private Sub InsertCodeForDisableSubmit(ByVal Page As System.Web.UI.Page)
         Try
-            If Not Page.IsClientScriptBlockRegistered("PopUpWindowV10") Then
+            If Not Page.IsClientScriptBlockRegistered("DisableSubmitv10") Then
                 Dim scriptBuilder As StringBuilder = New StringBuilder()
                 scriptBuilder.Append("<script language=""javascript"">" & ControlChars.CrLf)
                 scriptBuilder.Append(ControlChars.Tab + "<!--" & ControlChars.CrLf)

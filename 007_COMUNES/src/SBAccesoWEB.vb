@@ -11,8 +11,8 @@ Public Class SBAccesoWEB
 	
 	''' <summary>
 	''' Tries each address from Dns.Resolve in order and keeps the first connected socket. With
-	''' no addresses it returns Nothing. Socket.Connect throws when it cannot connect, so that
-	''' exception leaves the loop and reaches the caller's Catch.
+	''' no addresses, or none that connects, it returns Nothing; a socket that fails to connect is
+	''' closed and the next address is tried.
 	''' </summary>
 	Private Function ConnectSocket(ByVal server As String, ByVal port As Integer) As Socket
 		
@@ -27,7 +27,11 @@ Public Class SBAccesoWEB
 			
 			Dim tempSocket As Socket = New Socket(ipe.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
 			
-			tempSocket.Connect(ipe)
+			Try
+				tempSocket.Connect(ipe)
+			Catch
+				tempSocket.Close()
+			End Try
 			
 			If tempSocket.Connected Then
 				s = tempSocket
@@ -46,6 +50,7 @@ Public Class SBAccesoWEB
 	Public Function SocketSendReceive(ByVal server As String, ByVal querystring As String, ByVal port As Integer) As DataSet
 		
 		Dim dtsRetorno As New DataSet
+		Dim s As Socket = Nothing
 		Try
 			Dim ascii As [Encoding] = [Encoding].ASCII
 			
@@ -62,7 +67,7 @@ Public Class SBAccesoWEB
 			
 			Dim bytes As [Int32]
 			
-			Dim s As Socket = ConnectSocket(server, port)
+			s = ConnectSocket(server, port)
 			If s Is Nothing Then
 				
 				dtsRetorno.Tables.Add(New DataTable("nomina"))
@@ -141,6 +146,8 @@ Public Class SBAccesoWEB
 			dtsRetorno.Tables("nomina").Rows(0)("num_error") = 5006
 			
 			Return dtsRetorno
+		Finally
+			If Not s Is Nothing Then s.Close()
 		End Try
 		
 	End Function 

@@ -680,7 +680,7 @@ Public Class Libreria
     Private Sub InsertCodeForDisableSubmit(ByVal Page As Page)
         Dim strScript As System.Text.StringBuilder
         Try
-            If Not Page.IsClientScriptBlockRegistered("PopUpWindowV10") Then
+            If Not Page.IsClientScriptBlockRegistered("DisableSubmitv10") Then
                 strScript = New System.Text.StringBuilder
                 'Javascript code
                 strScript.Append("<script language=""javascript"">" & vbNewLine)

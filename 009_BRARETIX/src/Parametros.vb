@@ -12,6 +12,7 @@ Public Class Parametros
     End Sub
     Public Sub AgregarConAtributos(ByVal Nombre As String, ByVal Valor As String, ByVal ArregloAtrib As ArrayList)
         Arreglo.Add(New Elemento(Nombre, Valor, ArregloAtrib))
+        NumElementos = Arreglo.Count
     End Sub
     Public Function GeneraXML(ByVal root As String) As XmlDocument
         Dim doc As XmlDocument = New XmlDocument
@@ -103,5 +104,6 @@ Public Class Parametros
     End Function
     Public Sub Limpiar()
         Arreglo.Clear()
+        NumElementos = Arreglo.Count
     End Sub
 End Class

@@ -3,6 +3,6 @@
 <%@ Register TagPrefix="com" TagName="MsgError" Src="Com_MsgError.ascx" %>
 <html><body><form runat="server">
 <com:MsgError id="msgError" runat="server" />
-<com:Navegador id="navegador" runat="server" /><asp:Label id="lblPostBack" runat="server" />
+<com:Navegador id="navegador" runat="server" />
 <asp:Button id="btnVolver" runat="server" Text="Volver" />
 </form></body></html>

@@ -77,14 +77,24 @@ public class AlertOpeJalviZoTests
         Assert.Equal(new[] { "E", "F" }, Ordenes(Llamar("ListarAnulaReemplaza", "Usuario", u, "Ord_nro", "D" + u)));
     }
 
+    // Both take the name of a procedure without parameters; here two of the test's own, on its orders "G".
     [Fact]
-    public void ExecutaNoQueryEjecutaYExecutaConsultaLoMuestra()
+    public void ExecutaNoQueryYExecutaConsultaLlamanUnProcedimiento()
     {
+        using (SqlConnection c = new SqlConnection(Conexion))
+        {
+            c.Open();
+            new SqlCommand("CREATE OR REPLACE FUNCTION prueba_revisar() RETURNS TABLE (ord_nro text) LANGUAGE sql AS "
+                + "'UPDATE orden SET explicacion = ''revisada'' WHERE ord_nro = ''G'' || ord_agnm_usr RETURNING ord_nro'", c).ExecuteNonQuery();
+            new SqlCommand("CREATE OR REPLACE FUNCTION prueba_revisadas() RETURNS TABLE (ord_nro text, explicacion text) LANGUAGE sql AS "
+                + "'SELECT ord_nro, explicacion FROM orden WHERE ord_nro = ''G'' || ord_agnm_usr'", c).ExecuteNonQuery();
+        }
         Orden("G");
         string donde = " WHERE ord_nro = 'G" + u + "'";
-        Assert.Equal("true", Llamar("ExecutaNoQuery", "sp", "UPDATE orden SET explicacion = 'revisada'" + donde).DocumentElement.InnerText);
-        Assert.Equal("revisada", Llamar("ExecutaConsulta", "sp", "SELECT explicacion FROM orden" + donde).SelectSingleNode("//Table/explicacion").InnerText);
-        // A statement that fails answers false.
-        Assert.Equal("false", Llamar("ExecutaNoQuery", "sp", "UPDATE orden SET sin_columna = 1").DocumentElement.InnerText);
+        // SQL text is no procedure: it is not run.
+        Assert.Equal("false", Llamar("ExecutaNoQuery", "sp", "UPDATE orden SET explicacion = 'cambiada'" + donde).DocumentElement.InnerText);
+        Assert.Throws<WebException>(() => Llamar("ExecutaConsulta", "sp", "SELECT explicacion FROM orden" + donde));
+        Assert.Equal("true", Llamar("ExecutaNoQuery", "sp", "prueba_revisar").DocumentElement.InnerText);
+        Assert.Equal("revisada", Llamar("ExecutaConsulta", "sp", "prueba_revisadas").SelectSingleNode("//Table[ord_nro='G" + u + "']/explicacion").InnerText);
     }
 }
