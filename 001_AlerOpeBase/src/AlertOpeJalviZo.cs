@@ -7,29 +7,23 @@ namespace AlerOpeBase
     using System.Data.SqlClient;
     using System.Web.Configuration;
     using System.Web.Services;
-    using Microsoft.VisualBasic.CompilerServices;
 
     [WebService(Namespace = "http://tempuri.org/"), WebServiceBinding(ConformsTo = WsiProfiles.BasicProfile1_1), ToolboxItem(false)]
     public class AlertOpeJalviZo : System.Web.Services.WebService
     {
-        private string connectionString;
-        private SqlCommand SqlCommand;
         private SqlDataAdapter da;
 
         public AlertOpeJalviZo()
         {
-            this.connectionString = "";
-            this.SqlCommand = new SqlCommand();
             this.da = new SqlDataAdapter();
         }
 
         [WebMethod]
         public DataSet ActualizaNotificacion(string Usuario)
         {
-            System.Data.DataSet dataSet = null;
             System.Configuration.Configuration configuration = WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot");
             ConnectionStringSettings settings = configuration.ConnectionStrings.ConnectionStrings["AccesoJalviZo"];
-            DataSet dataSet2 = new DataSet();
+            DataSet dataSet = new DataSet();
             try
             {
                 using (SqlConnection connection = new SqlConnection(settings.ConnectionString))
@@ -38,28 +32,23 @@ namespace AlerOpeBase
                     this.da.SelectCommand.Parameters.AddWithValue("@NomUsuario", Usuario);
                     this.da.SelectCommand.CommandType = CommandType.StoredProcedure;
                     this.da.SelectCommand.CommandTimeout = 0;
-                    this.da.Fill(dataSet2, "Tabla");
+                    this.da.Fill(dataSet, "Tabla");
                     connection.Close();
-                    dataSet = dataSet2;
                     return dataSet;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                ProjectData.ClearProjectError();
             }
-            return dataSet;
+            return null;
         }
 
         [WebMethod]
         public DataSet ConsultaNotificacion(string Usuario)
         {
-            System.Data.DataSet dataSet = null;
             System.Configuration.Configuration configuration = WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot");
             ConnectionStringSettings settings = configuration.ConnectionStrings.ConnectionStrings["AccesoJalviZo"];
-            DataSet dataSet2 = new DataSet();
+            DataSet dataSet = new DataSet();
             try
             {
                 using (SqlConnection connection = new SqlConnection(settings.ConnectionString))
@@ -68,28 +57,23 @@ namespace AlerOpeBase
                     this.da.SelectCommand.Parameters.AddWithValue("@NomUsuario", Usuario);
                     this.da.SelectCommand.CommandType = CommandType.StoredProcedure;
                     this.da.SelectCommand.CommandTimeout = 0;
-                    this.da.Fill(dataSet2, "Tabla");
+                    this.da.Fill(dataSet, "Tabla");
                     connection.Close();
-                    dataSet = dataSet2;
                     return dataSet;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                ProjectData.ClearProjectError();
             }
-            return dataSet;
+            return null;
         }
 
         [WebMethod]
         public DataSet ConsultaOrden(string Usuario, string FechaOrden, string NroOrden)
         {
-            System.Data.DataSet dataSet = null;
             System.Configuration.Configuration configuration = WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot");
             ConnectionStringSettings settings = configuration.ConnectionStrings.ConnectionStrings["AccesoJalviZo"];
-            DataSet dataSet2 = new DataSet();
+            DataSet dataSet = new DataSet();
             try
             {
                 using (SqlConnection connection = new SqlConnection(settings.ConnectionString))
@@ -100,19 +84,15 @@ namespace AlerOpeBase
                     this.da.SelectCommand.Parameters.AddWithValue("@fechaRegistro", FechaOrden);
                     this.da.SelectCommand.CommandType = CommandType.StoredProcedure;
                     this.da.SelectCommand.CommandTimeout = 0;
-                    this.da.Fill(dataSet2, "Tabla");
+                    this.da.Fill(dataSet, "Tabla");
                     connection.Close();
-                    dataSet = dataSet2;
                     return dataSet;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                ProjectData.ClearProjectError();
             }
-            return dataSet;
+            return null;
         }
 
         [WebMethod]
@@ -121,16 +101,14 @@ namespace AlerOpeBase
             System.Configuration.Configuration configuration = WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot");
             ConnectionStringSettings settings = configuration.ConnectionStrings.ConnectionStrings["AccesoIMGlobal"];
             DataSet dataSet = new DataSet();
-            DataSet dataSet2;
             using (SqlConnection connection = new SqlConnection(settings.ConnectionString))
             {
                 SqlDataAdapter adapter = new SqlDataAdapter();
                 adapter.SelectCommand = new SqlCommand(sp, connection);
                 adapter.SelectCommand.CommandType = CommandType.StoredProcedure;
                 adapter.Fill(dataSet);
-                dataSet2 = dataSet;
             }
-            return dataSet2;
+            return dataSet;
         }
 
         [WebMethod]
@@ -139,34 +117,30 @@ namespace AlerOpeBase
             SqlConnection connection = new SqlConnection(WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot").ConnectionStrings.ConnectionStrings["AccesoIMGlobal"].ConnectionString);
             SqlCommand command = new SqlCommand(sp, connection);
             command.CommandType = CommandType.StoredProcedure;
-            bool flag1;
+            bool ejecutado;
             try
             {
                 connection.Open();
                 command.ExecuteNonQuery();
-                flag1 = true;
+                ejecutado = true;
             }
-            catch (Exception exception1)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                flag1 = false;
-                ProjectData.ClearProjectError();
+                ejecutado = false;
             }
             finally
             {
                 connection.Close();
             }
-            return flag1;
+            return ejecutado;
         }
 
         [WebMethod]
         public DataSet ListarAnulaReemplaza(string Usuario, string Ord_nro)
         {
-            System.Data.DataSet dataSet = null;
             System.Configuration.Configuration configuration = WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot");
             ConnectionStringSettings settings = configuration.ConnectionStrings.ConnectionStrings["AccesoJalviZo"];
-            DataSet dataSet2 = new DataSet();
+            DataSet dataSet = new DataSet();
             try
             {
                 using (SqlConnection connection = new SqlConnection(settings.ConnectionString))
@@ -176,19 +150,15 @@ namespace AlerOpeBase
                     this.da.SelectCommand.Parameters.AddWithValue("@Ord_nro", Ord_nro);
                     this.da.SelectCommand.CommandType = CommandType.StoredProcedure;
                     this.da.SelectCommand.CommandTimeout = 0;
-                    this.da.Fill(dataSet2, "Tabla");
+                    this.da.Fill(dataSet, "Tabla");
                     connection.Close();
-                    dataSet = dataSet2;
                     return dataSet;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                ProjectData.ClearProjectError();
             }
-            return dataSet;
+            return null;
         }
 
         [WebMethod]
@@ -197,7 +167,7 @@ namespace AlerOpeBase
             System.Configuration.Configuration configuration = WebConfigurationManager.OpenWebConfiguration("/MyWebSiteRoot");
             ConnectionStringSettings settings = configuration.ConnectionStrings.ConnectionStrings["AccesoJalviZo"];
             DataSet dataSet = new DataSet();
-            bool flag1;
+            bool ejecutado;
             try
             {
                 using (SqlConnection connection = new SqlConnection(settings.ConnectionString))
@@ -210,17 +180,14 @@ namespace AlerOpeBase
                     this.da.SelectCommand.CommandTimeout = 0;
                     this.da.Fill(dataSet, "Tabla");
                     connection.Close();
-                    flag1 = true;
+                    ejecutado = true;
                 }
             }
-            catch (Exception exception1)
+            catch (Exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
-                flag1 = false;
-                ProjectData.ClearProjectError();
+                ejecutado = false;
             }
-            return flag1;
+            return ejecutado;
         }
     }
 }
