@@ -39,8 +39,7 @@ Public Class Coneccion
         Dim myDataAdapter As SqlDataAdapter = New SqlDataAdapter()
         Dim myDataset As DataSet = New DataSet()
 
-        Dim ConsConecc As Object = Connec
-        Dim myConnection As SqlConnection = New SqlConnection(ConsConecc)
+        Dim myConnection As SqlConnection = New SqlConnection(Connec)
 
         myConnection.Open()
 
@@ -79,8 +78,7 @@ Public Class Coneccion
         Dim myDataset As DataSet = New DataSet()
 
 
-        Dim cadena As Object = Connec
-        Dim myConnection As SqlConnection = New SqlConnection(cadena)
+        Dim myConnection As SqlConnection = New SqlConnection(Connec)
 
         myConnection.Open()
         myDataAdapter.SelectCommand = New SqlCommand(strQuery, myConnection)

@@ -294,7 +294,7 @@ Public Class Service
         Dim ds As DataSet = CType(objconn.executeSPDatos("biztvscc_ConsultarEstadoParrillas", Param.GeneraDocXML("CONSULTA"), strconn), DataSet)
 
         Dim nDatos As Integer                                                           'contador elementos array
-        Dim i, o, n As Integer                                                                'contador de posiciones
+        Dim i, cant_detalle_parrillas, cant_clasif As Integer                                                                'contador de posiciones
         Dim r, rdet, rMega, rClas As DataRow                                                                'representa una fila 
         Dim p As PARRILLA                                    'dato cargado
         Dim Det_PARR() As DETALLE_PARRILLA
@@ -337,7 +337,7 @@ Public Class Service
 
             '-------- BUCLE PARA DETALLES  PARRILLAS ----------------------------------'
             ReDim Preserve Det_PARR(ds.Tables(1).Select("PARRID=" & p.PARRID.ToString).Length - 1)
-            o = 0
+            cant_detalle_parrillas = 0
             For Each rdet In ds.Tables(1).Select("PARRID=" & p.PARRID.ToString)
                 Det = New DETALLE_PARRILLA
                 Det.DET_PARRID = CType(rdet.Item("DET_PARRID").ToString, Integer)
@@ -368,7 +368,7 @@ Public Class Service
                 Next
                 '-------- BUCLE PARA CLASIFICACIONES  ----------------------------------'
                 ReDim Preserve Clas(ds.Tables(3).Select("DET_PARRID=" & Det.DET_PARRID.ToString).Length - 1)
-                n = 0
+                cant_clasif = 0
                 For Each rClas In ds.Tables(3).Select("DET_PARRID=" & Det.DET_PARRID.ToString)
                     Clasificacion = New CLASIFICACION
                     Clasificacion.CLA_ID = CType(rClas.Item("CLA_ID").ToString, Integer)
@@ -378,15 +378,15 @@ Public Class Service
                     Clasificacion.CLA_ID_CANAL = CType(rClas.Item("CLA_ID_CANAL").ToString, Integer)
                     Clasificacion.DET_PARRID_CANAL = CType(rClas.Item("DET_PARRID_CANAL").ToString, Integer)
                     Clasificacion.CLA_CANAL = CType(rClas.Item("CLA_CANAL").ToString, Integer)
-                    Clas(n) = Clasificacion
-                    n = n + 1                                                                           'incremento el indice
+                    Clas(cant_clasif) = Clasificacion
+                    cant_clasif = cant_clasif + 1                                                                           'incremento el indice
                 Next
                 '-------- FIN  BUCLE PARA CLASIFICACIONES  ----------------------------------'
                 Det.PRG_CLASIFICACION = Clas
                 Clas = Nothing
 
-                Det_PARR(o) = Det
-                o = o + 1
+                Det_PARR(cant_detalle_parrillas) = Det
+                cant_detalle_parrillas = cant_detalle_parrillas + 1
             Next
             '-------- FIN BUCLE PARA DETALLES  PARRILLAS ----------------------------------'
 

@@ -20,30 +20,30 @@ Public Class Service
     Private Function GetMotivo(ByVal cliente As String, ByVal soporte As String, ByVal ordennro As String, ByVal estado As String, ByVal ordenid As String, ByVal tipo As String, ByVal encabezado As String, ByVal pie As String, ByVal accion As String) As String
         Dim notificacion As New Notificaciones.Notificaciones()
         Dim res As DataSet
-        Dim ds As String
+        Dim sql As String
         Dim detalle As String = encabezado
         Dim mensaje As String
         detalle = String.Format(detalle, ordennro, cliente, accion, soporte)
         Try
             If tipo.Trim = "1" Then
-                ds = String.Format("select aviso from view_aviso_sin_exhibicion where ordid ={0}", CLng(ordenid))
-                res = objconn.executeQuery(ds, strconn)
+                sql = String.Format("select aviso from view_aviso_sin_exhibicion where ordid ={0}", CLng(ordenid))
+                res = objconn.executeQuery(sql, strconn)
                 If res.Tables.Count <> 0 Then
                     For Each Row As DataRow In res.Tables(0).Rows
                         detalle = detalle + Row.Item("aviso").ToString() + Chr(13) + Chr(10)
                     Next
                 End If
             ElseIf tipo.Trim = "2" Then
-                ds = String.Format("select ord_motivo_rechazo from orden_rechazo where ordid ={0}", CLng(ordenid))
-                res = objconn.executeQuery(ds, strconn)
+                sql = String.Format("select ord_motivo_rechazo from orden_rechazo where ordid ={0}", CLng(ordenid))
+                res = objconn.executeQuery(sql, strconn)
                 If res.Tables.Count <> 0 Then
                     For Each Row As DataRow In res.Tables(0).Rows
                         detalle = detalle + Notificaciones.TranslateMotivoRechazo.GetMotivoRechazo(Row.Item("ord_motivo_rechazo").ToString()) + Chr(13) + Chr(10)
                     Next
                 End If
             ElseIf tipo.Trim = "3" Then
-                ds = String.Format("select ord_motivo_rechazo from orden_rechazo where ordid ={0}", CLng(ordenid))
-                res = objconn.executeQuery(ds, strconn)
+                sql = String.Format("select ord_motivo_rechazo from orden_rechazo where ordid ={0}", CLng(ordenid))
+                res = objconn.executeQuery(sql, strconn)
                 If res.Tables.Count <> 0 Then
                     For Each Row As DataRow In res.Tables(0).Rows
                         detalle = detalle + Row.Item("ord_motivo_rechazo").ToString() + Chr(13) + Chr(10)
@@ -54,7 +54,7 @@ Public Class Service
             detalle = ""
         End Try
         If (detalle.Length > 0) Then
-            detalle = detalle + pie.ToString()
+            detalle = detalle + pie
         End If
         Return detalle
     End Function
@@ -125,9 +125,7 @@ Public Class Service
         Dim result As New Resultado
         Param.Limpiar()
         Param.Agregar("compania", compania)
-        Dim res As DataSet = objconn.executeSPDatos("sp_BuscaProgramas", Param.GeneraDocXML("parametros"), strconn)
-
-        Return res
+        Return objconn.executeSPDatos("sp_BuscaProgramas", Param.GeneraDocXML("parametros"), strconn)
     End Function
 
     Public Function PublicarDetalleOrdenes(ByVal detalle As DetalleOrden) As Resultado
