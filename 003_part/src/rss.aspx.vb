@@ -21,7 +21,7 @@ Partial Public Class RssFeedPage
     Protected WithEvents form1 As System.Web.UI.HtmlControls.HtmlForm
 
     Private Sub getCanalRSS()
-        Dim len As Integer
+        Dim veces_por_hora As Integer
         Dim cada_cuantos_minutos As Integer
         Dim writer As New System.Xml.XmlTextWriter(Response.OutputStream, System.Text.Encoding.UTF8)
         Try
@@ -29,17 +29,17 @@ Partial Public Class RssFeedPage
         Catch ex As Exception
             cada_cuantos_minutos = 5
         End Try
-        len = Int(60 / cada_cuantos_minutos)
+        veces_por_hora = Int(60 / cada_cuantos_minutos)
         writer.WriteStartDocument()
         writer.WriteStartElement("rss")
         writer.WriteAttributeString("xmlns:syn", "http://purl.org/rss/1.0/modules/syndication/")
         writer.WriteAttributeString("version", "2.0")
         writer.WriteStartElement("channel")
         writer.WriteElementString("title", ConfigurationManager.AppSettings("rss_title").ToString)
-        writer.WriteElementString("link", Request.Url.AbsoluteUri.ToString)
+        writer.WriteElementString("link", Request.Url.AbsoluteUri)
         writer.WriteElementString("description", ConfigurationManager.AppSettings("rss_description").ToString)
         writer.WriteElementString("syn:updatePeriod", "hourly")
-        writer.WriteElementString("syn:updateFrequency", len.ToString)
+        writer.WriteElementString("syn:updateFrequency", veces_por_hora.ToString)
         writer.WriteElementString("syn:updateBase", "1971-01-01T00:00+00:00")
         Dim datasetordenes As DataSet = LlenarDataSetOrdenes()
         If datasetordenes.Tables.Count <> 0 Then
@@ -125,7 +125,7 @@ Partial Public Class RssFeedPage
             msg = ""
         End Try
         If msg.Length > 0 Then
-            msg = msg + pie.ToString()
+            msg = msg + pie
         End If
         Return msg
     End Function
