@@ -38,7 +38,7 @@ Public Class rss
 
         Dim ordenesRechazadas As DataSet
         Dim Writer As System.Xml.XmlTextWriter
-        Dim MinutosToHora As Integer
+        Dim VecesPorHora As Integer
         Dim cada_cuantos_minutos_actualizar As Integer
         Writer = New System.Xml.XmlTextWriter(Response.OutputStream, System.Text.Encoding.UTF8)
 
@@ -50,17 +50,17 @@ Public Class rss
             cada_cuantos_minutos_actualizar = 5 '60 minutos / 5 minutos = 12 veces a la hora
         End Try
 
-        MinutosToHora = Int(60 / cada_cuantos_minutos_actualizar)
+        VecesPorHora = Int(60 / cada_cuantos_minutos_actualizar)
         Writer.WriteStartDocument()
         Writer.WriteStartElement("rss")
         Writer.WriteAttributeString("xmlns:syn", "http://purl.org/rss/1.0/modules/syndication/")
         Writer.WriteAttributeString("version", "2.0")
         Writer.WriteStartElement("channel")
         Writer.WriteElementString("title", "Ordenes Rechazadas")
-        Writer.WriteElementString("link", Request.Url.AbsoluteUri.ToString())
+        Writer.WriteElementString("link", Request.Url.AbsoluteUri)
         Writer.WriteElementString("description", "Órdenes Electrónicas Rechazadas por los Canales de Televisión")
         Writer.WriteElementString("syn:updatePeriod", "hourly")
-        Writer.WriteElementString("syn:updateFrequency", MinutosToHora.ToString())
+        Writer.WriteElementString("syn:updateFrequency", VecesPorHora.ToString())
         Writer.WriteElementString("syn:updateBase", "1971-01-01T00:00+00:00")
 
 
@@ -138,7 +138,6 @@ Public Class rss
 
 
         Dim datos As DataSet
-        Dim mensaje As String
         Dim loConex As New Coneccion
         Dim baseintermedia As String
         Dim sql As String
@@ -186,8 +185,7 @@ Public Class rss
             sMensaje = ""
         End Try
 
-        mensaje = sMensaje
-        Return mensaje
+        Return sMensaje
 
     End Function
 
