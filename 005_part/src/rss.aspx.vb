@@ -24,7 +24,7 @@ Partial Class rss
         _xml_writer.WriteAttributeString("version", "2.0")
         _xml_writer.WriteStartElement("channel")
         _xml_writer.WriteElementString("title", "Ordenes Rechazadas")
-        _xml_writer.WriteElementString("link", Request.Url.AbsoluteUri.ToString())
+        _xml_writer.WriteElementString("link", Request.Url.AbsoluteUri)
         _xml_writer.WriteElementString("description", "Órdenes Electrónicas Rechazadas por los Canales de Televisión")
         _xml_writer.WriteElementString("syn:updatePeriod", "hourly")
         _xml_writer.WriteElementString("syn:updateFrequency", _x_hora.ToString())
@@ -35,10 +35,10 @@ Partial Class rss
                 _xml_writer.WriteStartElement("item")
                 _xml_writer.WriteElementString("author", String.Format("Rechazo", _dr.Item("ordid").ToString))
                 _xml_writer.WriteElementString("title", String.Format("Orden {0} Rechazada", _
-                                                                      _dr.Item(("ord_nro")).ToString))
-                _xml_writer.WriteElementString("description", GetMotivoRechazo(_dr.Item(("ord_estado")).ToString, _dr.Item(("ordid")).ToString))
-                _xml_writer.WriteElementString("link", String.Format("?orden={0}", _dr.Item(("ordid")).ToString))
-                _xml_writer.WriteElementString("pubDate", _dr.Item(("ord_fec_rechazo")).ToString)
+                                                                      _dr.Item("ord_nro").ToString))
+                _xml_writer.WriteElementString("description", GetMotivoRechazo(_dr.Item("ord_estado").ToString, _dr.Item("ordid").ToString))
+                _xml_writer.WriteElementString("link", String.Format("?orden={0}", _dr.Item("ordid").ToString))
+                _xml_writer.WriteElementString("pubDate", _dr.Item("ord_fec_rechazo").ToString)
                 _xml_writer.WriteEndElement()
 
             Next
@@ -97,7 +97,7 @@ Partial Class rss
                 _data_set_ordenes = _conector.executeQuery(_str_sql, _str_base_conexion)
                 If _data_set_ordenes.Tables.Count <> 0 Then
                     For Each _dr As DataRow In _data_set_ordenes.Tables(0).Rows
-                        _motivo_rechazo += _dr.Item(("aviso")).ToString + "<br><br>"
+                        _motivo_rechazo += _dr.Item("aviso").ToString + "<br><br>"
                     Next
                 End If
             ElseIf estado.Trim = "5" Then
