@@ -18,7 +18,7 @@ Partial Class rss
         Catch ex As Exception
             tiempo_actualizacion_minutos = 5
         End Try
-        Dim tiempo_update_horas As Integer = CInt(Int(60 / tiempo_actualizacion_minutos))
+        Dim veces_por_hora As Integer = CInt(Int(60 / tiempo_actualizacion_minutos))
 
 
         'Escribe los datos del documento.
@@ -38,12 +38,12 @@ Partial Class rss
 
         rssWriter.WriteElementString("title", "Ordenes Rechazadas")
 
-        rssWriter.WriteElementString("link", Request.Url.AbsoluteUri.ToString())
+        rssWriter.WriteElementString("link", Request.Url.AbsoluteUri)
         rssWriter.WriteElementString("description", "Órdenes Electrónicas Rechazadas por los Canales de Televisión")
 
         'Escriba los elementos de sindicación después de la descripción del canal y antes de los elementos <item>.
         rssWriter.WriteElementString("syn:updatePeriod", "hourly")
-        rssWriter.WriteElementString("syn:updateFrequency", tiempo_update_horas.ToString)
+        rssWriter.WriteElementString("syn:updateFrequency", veces_por_hora.ToString)
         rssWriter.WriteElementString("syn:updateBase", "1971-01-01T00:00+00:00")
 
         'se llena el dataset con los datos de las ordenes
