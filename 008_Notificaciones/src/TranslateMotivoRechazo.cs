@@ -11,12 +11,10 @@ namespace Notificaciones
             // Disabling the resolver keeps external entities and DTDs in the incoming text from
             // being fetched.
             xmldoc.XmlResolver = null;
-            string motrechazo = "";
             xmldoc.LoadXml(motivo);
             XmlNode node = xmldoc.SelectSingleNode("./descendant::mot_rechazo");
             // Throws if no mot_rechazo element exists, because the node is then null.
-            motrechazo = node.InnerText;
-            return motrechazo;
+            return node.InnerText;
         }
         public static string GetDetOrdIdFromMotivoRechazo(string motivo)
         {
@@ -29,14 +27,14 @@ namespace Notificaciones
             XmlNode node =xmldoc.SelectSingleNode("./descendant::rechazo");
 
             XmlNodeList elemList = node.SelectNodes("./descendant::detalles");
-            foreach (XmlNode node1 in elemList)
+            foreach (XmlNode detallesNode in elemList)
             {
-                foreach (XmlNode node2 in node1.ChildNodes)
+                foreach (XmlNode childNode in detallesNode.ChildNodes)
                 {
                     // Only direct children named detid count; text and other elements are skipped.
-                    if (node2.Name == "detid")
+                    if (childNode.Name == "detid")
                     { 
-                        detord_id = node2.InnerText;
+                        detord_id = childNode.InnerText;
                         detalles = detalles+detord_id+",";
                     }
                 }
