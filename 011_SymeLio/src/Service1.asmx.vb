@@ -18,7 +18,6 @@ Imports System.Text
     Private myCommand As SqlCommand
     Private myDataset As DataSet
     Private myString As String
-    Private myStringBuilder As StringBuilder
     Private myStringReader As StringReader
 
     Private myDatasetLog As DataSet
@@ -99,8 +98,7 @@ Imports System.Text
             myError.Agregar("ws_error", "Ejecutar.asmx")
             myError.Agregar("met_error", "Canales")
             myString = myError.GeneraXML("error").InnerXml
-            myStringBuilder = New StringBuilder(myString)
-            myStringReader = New StringReader(myStringBuilder.ToString)
+            myStringReader = New StringReader(myString)
             myDataset = New DataSet()
             myDataset.ReadXml(myStringReader)
             Return myDataset
@@ -233,8 +231,7 @@ Imports System.Text
             myError.Agregar("ws_error", "Ejecutar.asmx")
             myError.Agregar("met_error", "Canales")
             myString = myError.GeneraXML("error").InnerXml
-            myStringBuilder = New StringBuilder(myString)
-            myStringReader = New StringReader(myStringBuilder.ToString)
+            myStringReader = New StringReader(myString)
             myDataset = New DataSet()
             myDataset.ReadXml(myStringReader)
             Return myDataset
@@ -262,8 +259,7 @@ Imports System.Text
             myError.Agregar("ws_error", "Ejecutar.asmx")
             myError.Agregar("met_error", "Canales")
             myString = myError.GeneraXML("error").InnerXml
-            myStringBuilder = New StringBuilder(myString)
-            myStringReader = New StringReader(myStringBuilder.ToString)
+            myStringReader = New StringReader(myString)
             myDataset = New DataSet()
             myDataset.ReadXml(myStringReader)
             Return myDataset
@@ -287,9 +283,7 @@ Imports System.Text
         Return Ejecutar(StrKeyConn, StrXMLDatos, "SpServ_ActualizaRechazoTemas")
     End Function
     <WebMethod()> Public Function ACTUALIZAR_ORDENES_PUBLICIDAD(ByVal StrXMLDatos As String) As System.Data.DataSet
-        Dim dts As System.Data.DataSet
-        dts = Ejecutar("JalviZo", StrXMLDatos, "SpServActualizar_OrdenesPublicidad", "TEXT")
-        Return dts
+        Return Ejecutar("JalviZo", StrXMLDatos, "SpServActualizar_OrdenesPublicidad", "TEXT")
     End Function
 
 End Class
@@ -311,17 +305,13 @@ Public Class Log
             'Seteamos valores
             Dim intpos As Integer
             Dim nom_archivo As String
-            Dim nom_archivox As String
-            Dim nom_archivoy As String
-            Dim nom_archivoz As String
-            Dim nom_archivoen As String
+            Dim nom_archivo_base As String
+            Dim nom_archivo_fecha As String
 
 
-            nom_archivox = nombreArchivo.Remove(nombreArchivo.Length - 4, 4)
-            nom_archivoy = Format(Now(), "yyyyMMdd").ToString
-            nom_archivoz = "."
-            nom_archivoen = nombreArchivo
-            nom_archivo = nom_archivox + nom_archivoy + nom_archivoz + nom_archivoen.Split(".")(1)
+            nom_archivo_base = nombreArchivo.Remove(nombreArchivo.Length - 4, 4)
+            nom_archivo_fecha = Format(Now(), "yyyyMMdd")
+            nom_archivo = nom_archivo_base + nom_archivo_fecha + "." + nombreArchivo.Split(".")(1)
 
             Dim objFileAccess As New System.IO.StreamWriter(nom_archivo, True)
 
