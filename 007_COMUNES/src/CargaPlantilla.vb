@@ -65,7 +65,7 @@ Public Class CargaPlantilla
         Dim IdentifSubDetalle As Integer
         Dim IdentifTotal As Integer
         Dim Contador As Integer
-        Dim Final As String
+        Dim EncabezadoArchivo As String
         Dim StrArea As String
         Dim IniTipReg As Integer
         Dim FinTipReg As Integer
@@ -159,11 +159,10 @@ Public Class CargaPlantilla
 
             Select Case TipoLinea
                 Case "LF"
-                    ' Despite the names, FinTipReg takes the start position and IniTipReg the end.
-                    ' The record type is Mid(line, FinTipReg, IniTipReg - FinTipReg + 1), so
+                    ' The record type is Mid(line, IniTipReg, FinTipReg - IniTipReg + 1), so
                     ' positions 1 and 2 give the first two characters.
-                    FinTipReg = CType(DatasetGrupos.Tables("Plantilla1").Rows(0).Item("pla_posini_tipreg").ToString, Integer)
-                    IniTipReg = CType(DatasetGrupos.Tables("Plantilla1").Rows(0).Item("pla_posfin_tipreg").ToString, Integer)
+                    IniTipReg = CType(DatasetGrupos.Tables("Plantilla1").Rows(0).Item("pla_posini_tipreg").ToString, Integer)
+                    FinTipReg = CType(DatasetGrupos.Tables("Plantilla1").Rows(0).Item("pla_posfin_tipreg").ToString, Integer)
                 Case "DL"
                     ' UbicTipReg is a 1-based field number. Every delimited line must have at
                     ' least that many fields, or the indexing below throws outside any handler.
@@ -194,7 +193,7 @@ Public Class CargaPlantilla
             ' that the sample is a data line, and it is never parsed.
             If Left(OrganizacionPlantilla, 1) = "H" Then
                 'Si es Multiarchivo Separo el encabezado
-                Final = myFile.ReadLine()
+                EncabezadoArchivo = myFile.ReadLine()
             End If
 
             ' Only this one line is sampled for plain text and layout. Later lines are checked
@@ -271,11 +270,11 @@ Public Class CargaPlantilla
                         If Not EncabezadoEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(EncabezadoEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(EncabezadoEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
                                     Select Case StrArea
                                         Case TipoEnc
                                             'Carga Encabezados
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", EncabezadoEscribir, datasetdatosfijos, DsEncabezado, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", EncabezadoEscribir, datasetdatosfijos, DsEncabezado, IniTipReg, FinTipReg)
                                         Case Else
                                             'Tipo de Registro No Coincide
                                             AgregarError(DsErrores, Contador, "Tipo de Registro", StrArea, "El Tipo de Registro no coincide con la plantilla")
@@ -304,10 +303,10 @@ Public Class CargaPlantilla
                         If Not DetalleEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(DetalleEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(DetalleEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
                                     Select Case StrArea
                                         Case TipoDet
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsDetalle, IniTipReg, FinTipReg)
                                         Case Else
                                             'Tipo de Registro No Coincide
                                             AgregarError(DsErrores, Contador, "Tipo de Registro", StrArea, "El Tipo de Registro no coincide con la plantilla")
@@ -338,10 +337,10 @@ Public Class CargaPlantilla
                         If Not DetalleEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(DetalleEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(DetalleEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
                                     Select Case StrArea
                                         Case TipoDet
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsDetalle, IniTipReg, FinTipReg)
                                         ' Header and total lines are accepted and skipped; only
                                         ' detail lines become rows.
                                         Case TipoCab, TipoTot
@@ -376,11 +375,11 @@ Public Class CargaPlantilla
                         If Not SubDetalleEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(SubDetalleEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(SubDetalleEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
                                     Select Case StrArea
                                         Case TipoSubDet
                                             'Carga SubDetalle
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", SubDetalleEscribir, datasetdatosfijos, DsSubDetalle, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", SubDetalleEscribir, datasetdatosfijos, DsSubDetalle, IniTipReg, FinTipReg)
                                         Case Else
                                             'Tipo de Registro No Coincide
                                             AgregarError(DsErrores, Contador, "Tipo de Registro", StrArea, "El Tipo de Registro no coincide con la plantilla")
@@ -410,10 +409,10 @@ Public Class CargaPlantilla
                         If Not DetalleEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(DetalleEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(DetalleEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
                                     Select Case StrArea
                                         Case TipoEnc
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsEncabezado, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsEncabezado, IniTipReg, FinTipReg)
                                             ' The parent key is read from the last row in
                                             ' Plantilla1, if there is one. That is the header just
                                             ' read only if ConfirmaCondicional accepted it. Detail
@@ -421,7 +420,7 @@ Public Class CargaPlantilla
                                             If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
                                         Case TipoDet
                                             'Carga Detalle
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", DetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg, ClaveForaneaEnc, EncabezadoPadre)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", DetalleEscribir, datasetdatosfijos, DsDetalle, IniTipReg, FinTipReg, ClaveForaneaEnc, EncabezadoPadre)
                                             ' DetalleHijo is the key of the last detail row and
                                             ' links the subdetail lines that follow. Subdetails
                                             ' that come before any detail get 0.
@@ -461,18 +460,18 @@ Public Class CargaPlantilla
                         If Not DetalleEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(DetalleEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(DetalleEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
                                     Select Case StrArea
                                         Case TipoEnc
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsEncabezado, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", DetalleEscribir, datasetdatosfijos, DsEncabezado, IniTipReg, FinTipReg)
                                             If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then EncabezadoPadre = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaEnc).ToString
                                         Case TipoDet
                                             'Carga Detalle
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", DetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg, ClaveForaneaEnc, EncabezadoPadre)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", DetalleEscribir, datasetdatosfijos, DsDetalle, IniTipReg, FinTipReg, ClaveForaneaEnc, EncabezadoPadre)
                                             If datasetdatosfijos.Tables("Plantilla3").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla3").Rows(datasetdatosfijos.Tables("Plantilla3").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case TipoSubDet
                                             'Carga SubDetalle
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla5", DetalleEscribir, datasetdatosfijos, DsSubDetalle, FinTipReg, IniTipReg, ClaveForaneaDet, DetalleHijo)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla5", DetalleEscribir, datasetdatosfijos, DsSubDetalle, IniTipReg, FinTipReg, ClaveForaneaDet, DetalleHijo)
                                         Case Else
                                             'Tipo de Registro No Coincide
                                             AgregarError(DsErrores, Contador, "Tipo de Registro", StrArea, "El Tipo de Registro no coincide con la plantilla")
@@ -509,18 +508,18 @@ Public Class CargaPlantilla
                         If Not SubDetalleEscribir = Nothing Then
                             Select Case TipoLinea
                                 Case "LF"
-                                    StrArea = Trim(Mid(SubDetalleEscribir, FinTipReg, (IniTipReg - FinTipReg + 1)))
+                                    StrArea = Trim(Mid(SubDetalleEscribir, IniTipReg, (FinTipReg - IniTipReg + 1)))
 
                                     Select Case StrArea
                                         Case TipoDet
                                             'Carga Detalle
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", SubDetalleEscribir, datasetdatosfijos, DsDetalle, FinTipReg, IniTipReg)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla1", SubDetalleEscribir, datasetdatosfijos, DsDetalle, IniTipReg, FinTipReg)
                                             ' In DS the detail key comes from Plantilla1, the top
                                             ' level.
                                             If datasetdatosfijos.Tables("Plantilla1").Rows.Count > 0 Then DetalleHijo = datasetdatosfijos.Tables("Plantilla1").Rows(datasetdatosfijos.Tables("Plantilla1").Rows.Count - 1)(ClaveForaneaDet).ToString
                                         Case TipoSubDet
                                             'Carga SubDetalle
-                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", SubDetalleEscribir, datasetdatosfijos, DsSubDetalle, FinTipReg, IniTipReg, ClaveForaneaDet, DetalleHijo)
+                                            CargarLineaFijo(ConID, Sesion, Contador, "Plantilla3", SubDetalleEscribir, datasetdatosfijos, DsSubDetalle, IniTipReg, FinTipReg, ClaveForaneaDet, DetalleHijo)
                                         Case Else
                                             'Tipo de Registro No Coincide
                                             AgregarError(DsErrores, Contador, "Tipo de Registro", StrArea, "El Tipo de Registro no coincide con la plantilla")
@@ -601,8 +600,6 @@ Public Class CargaPlantilla
     Public Sub CreaClavesYRelaciones(ByVal Organizacion As String, ByRef DsTablas As Data.DataSet, Optional ByRef ClEncabezado As String = "", Optional ByRef ClDetalle As String = "", Optional ByRef ClSubdetalle As String = "")
         Dim DatasetPrimaryKeys As New Data.DataSet
         Dim relatable As Data.DataRelation
-        Dim relatable2 As Data.DataRelation
-        Dim relatable3 As Data.DataRelation
         Dim NombreColumna As String
         DatasetPrimaryKeys.Clear()
         ' ObtenerPrimaryKeys is called with whatever Param holds at this point. From Cargar that
@@ -678,7 +675,7 @@ Public Class CargaPlantilla
                 DsTablas.Tables("Plantilla5").PrimaryKey = New DataColumn() {DsTablas.Tables("Plantilla5").Columns(ClSubdetalle)}
 
                 relatable = DsTablas.Relations.Add("EncDetRel", DsTablas.Tables("Plantilla1").Columns(ClEncabezado), DsTablas.Tables("Plantilla3").Columns(ClEncabezado))
-                relatable2 = DsTablas.Relations.Add("DetSubRel", DsTablas.Tables("Plantilla3").Columns(ClDetalle), DsTablas.Tables("Plantilla5").Columns(ClDetalle))
+                DsTablas.Relations.Add("DetSubRel", DsTablas.Tables("Plantilla3").Columns(ClDetalle), DsTablas.Tables("Plantilla5").Columns(ClDetalle))
 
 
             ' In DS the detail is the top level in Plantilla1 and the subdetail goes to
@@ -697,7 +694,7 @@ Public Class CargaPlantilla
                 DsTablas.Tables("Plantilla3").Columns(ClSubdetalle).ReadOnly = True
                 DsTablas.Tables("Plantilla3").PrimaryKey = New DataColumn() {DsTablas.Tables("Plantilla3").Columns(ClSubdetalle)}
 
-                relatable3 = DsTablas.Relations.Add("EncDetRel", DsTablas.Tables("Plantilla1").Columns(ClDetalle), DsTablas.Tables("Plantilla3").Columns(ClDetalle))
+                DsTablas.Relations.Add("EncDetRel", DsTablas.Tables("Plantilla1").Columns(ClDetalle), DsTablas.Tables("Plantilla3").Columns(ClDetalle))
 
 
         End Select
@@ -1226,11 +1223,11 @@ Public Class CargaPlantilla
             ' 123.45. Val always reads "." as the decimal point. A value no longer than that count
             ' throws, and the caller reports it as a type error.
             Case "DECIMAL"
-                Dim entero As Integer
-                Dim decimales As Decimal
-                decimales = CDec(Left(Valor, Len(Valor) - CInt(Arreglo(1))))
-                entero = CInt(Right(Valor, CInt(Arreglo(1))))
-                Fila.Item(Campo) = Convert.ToDouble(decimales) + Val(CStr(0) & "." & Right(Valor, CInt(Arreglo(1))))
+                Dim ParteDecimal As Integer
+                Dim ParteEntera As Decimal
+                ParteEntera = CDec(Left(Valor, Len(Valor) - CInt(Arreglo(1))))
+                ParteDecimal = CInt(Right(Valor, CInt(Arreglo(1))))
+                Fila.Item(Campo) = Convert.ToDouble(ParteEntera) + Val("0." & Right(Valor, CInt(Arreglo(1))))
 
 
             Case "TRADUCE"

@@ -96,7 +96,7 @@ Public Class Com_Navegador
 
             dsCP = objNavegador.AgregarCheckpoint(StrKeyConn, param.GeneraDocXML("parametros"))
 
-            If CType(objErrores.RevisarErrores(dsCP, _idMsgError, Response, _Aplicacion, _Servicio, False, False, Session("sesID")), Double) = 0 Then
+            If objErrores.RevisarErrores(dsCP, _idMsgError, Response, _Aplicacion, _Servicio, False, False, Session("sesID")) = 0 Then
 
                 exito = True
                 ' The stack is pushed and persisted only after the server accepts the
@@ -136,7 +136,7 @@ Public Class Com_Navegador
 
         dsResultado = objNavegador.SacarCheckpoint(StrKeyConn, param.GeneraDocXML("parametros"))
 
-        If CType(objErrores.RevisarErrores(dsResultado, _idMsgError, Response, _Aplicacion, _Servicio, False, False, Session("sesID")), Double) = 0 Then
+        If objErrores.RevisarErrores(dsResultado, _idMsgError, Response, _Aplicacion, _Servicio, False, False, Session("sesID")) = 0 Then
 
             param.Limpiar()
             param.Agregar("sesID", Session("sesID"))
@@ -169,7 +169,7 @@ Public Class Com_Navegador
 
         dsResultado = objNavegador.LimpiarCheckpoint(StrKeyConn, param.GeneraDocXML("parametros"))
 
-        If CType(objErrores.RevisarErrores(dsResultado, _idMsgError, Response, _Aplicacion, _Servicio, False, False, Session("sesID")), Double) = 0 Then
+        If objErrores.RevisarErrores(dsResultado, _idMsgError, Response, _Aplicacion, _Servicio, False, False, Session("sesID")) = 0 Then
             param.Limpiar()
             param.Agregar("sesID", Session("sesID"))
             param.Agregar("ctxID", "StackNav")
@@ -206,7 +206,7 @@ Public Class Com_Navegador
     ''' returned.
     ''' </summary>
     Private Function Pop(ByRef Stack As Label) As Integer
-        Dim strPop As String, intVal0 As Integer, intVal1 As Integer
+        Dim strPop As String, intDigitoBajo As Integer, intDigitoAlto As Integer
 
         If Stack.Text.Length > 0 Then
             strPop = Right(Stack.Text, 2)
@@ -215,21 +215,21 @@ Public Class Com_Navegador
             strPop = "00"
         End If
 
-        intVal0 = Asc(strPop.Substring(1, 1))
-        If intVal0 >= 65 Then
-            intVal0 -= 55
+        intDigitoBajo = Asc(strPop.Substring(1, 1))
+        If intDigitoBajo >= 65 Then
+            intDigitoBajo -= 55
         Else
-            intVal0 -= 48
+            intDigitoBajo -= 48
         End If
 
-        intVal1 = Asc(strPop.Substring(0, 1))
-        If intVal1 >= 65 Then
-            intVal1 -= 55
+        intDigitoAlto = Asc(strPop.Substring(0, 1))
+        If intDigitoAlto >= 65 Then
+            intDigitoAlto -= 55
         Else
-            intVal1 -= 48
+            intDigitoAlto -= 48
         End If
 
-        Pop = (intVal1 * 36) + intVal0
+        Pop = (intDigitoAlto * 36) + intDigitoBajo
     End Function
 
     ''' <summary>
@@ -238,13 +238,13 @@ Public Class Com_Navegador
     ''' </summary>
     Private Sub Put(ByRef Stack As Label, ByVal Valor As Integer)
         Dim strNuevoValor As String
-        Dim intVal0 As Integer
+        Dim intDigitoBajo As Integer
 
-        intVal0 = Valor Mod 36
-        If intVal0 >= 10 Then
-            strNuevoValor = Chr(55 + intVal0)
+        intDigitoBajo = Valor Mod 36
+        If intDigitoBajo >= 10 Then
+            strNuevoValor = Chr(55 + intDigitoBajo)
         Else
-            strNuevoValor = "" & intVal0
+            strNuevoValor = "" & intDigitoBajo
         End If
 
         ' The low digit was built first, so the high digit is prepended to it.
@@ -312,38 +312,38 @@ Public Class Parametros
 
     Public Function GeneraXML(ByVal root As String) As XmlDocument
         Dim objXML As New XmlDocument
-        Dim obj As XmlElement
+        Dim objElem As XmlElement
 
         objXML.AppendChild(objXML.CreateElement(root))
-        Dim obje As Parametro
+        Dim objParam As Parametro
         ' Every entry must be a Parametro. An Elemento added by AgregarConAtributos makes this
         ' loop's cast throw.
-        For Each obje In Arreglo
+        For Each objParam In Arreglo
             ' Names become element names, so they must be valid XML names. InnerText escapes
             ' the values.
-            obj = objXML.CreateElement(obje.Nombre)
-            obj.InnerText = obje.Valor
-            objXML.DocumentElement.AppendChild(obj)
+            objElem = objXML.CreateElement(objParam.Nombre)
+            objElem.InnerText = objParam.Valor
+            objXML.DocumentElement.AppendChild(objElem)
 
         Next
 
         GeneraXML = objXML
 
         objXML = Nothing
-        obj = Nothing
+        objElem = Nothing
     End Function
 
     Public Function GeneraDocXML(ByVal root As String) As String
         Dim objXML As New XmlDocument
-        Dim obj As XmlElement
+        Dim objElem As XmlElement
         Dim Documento As String
 
         objXML.AppendChild(objXML.CreateElement(root))
-        Dim obje As Parametro
-        For Each obje In Arreglo
-            obj = objXML.CreateElement(obje.Nombre)
-            obj.InnerText = obje.Valor
-            objXML.DocumentElement.AppendChild(obj)
+        Dim objParam As Parametro
+        For Each objParam In Arreglo
+            objElem = objXML.CreateElement(objParam.Nombre)
+            objElem.InnerText = objParam.Valor
+            objXML.DocumentElement.AppendChild(objElem)
         Next
 
         ' The encoding declaration is only prepended text. The returned value is still a .NET
@@ -354,7 +354,7 @@ Public Class Parametros
         GeneraDocXML = Documento
 
         objXML = Nothing
-        obj = Nothing
+        objElem = Nothing
     End Function
 
     Public Sub InicializarXML(ByRef objXML As XmlDocument, ByVal NombreRaiz As String)
@@ -367,10 +367,10 @@ Public Class Parametros
 
         objXML.DocumentElement.AppendChild(objNode)
 
-        Dim obje As Parametro
-        For Each obje In Arreglo
-            objElem = objXML.CreateElement(obje.Nombre)
-            objElem.InnerText = obje.Valor
+        Dim objParam As Parametro
+        For Each objParam In Arreglo
+            objElem = objXML.CreateElement(objParam.Nombre)
+            objElem.InnerText = objParam.Valor
             objNode.AppendChild(objElem)
         Next
         objElem = Nothing
@@ -382,10 +382,10 @@ Public Class Parametros
         Dim objNode As XmlNode = objXML.DocumentElement.SelectSingleNode("//" & NombreNodo)
         Dim objElem As XmlElement
 
-        Dim obje As Parametro
-        For Each obje In Arreglo
-            objElem = objXML.CreateElement(obje.Nombre)
-            objElem.InnerText = obje.Valor
+        Dim objParam As Parametro
+        For Each objParam In Arreglo
+            objElem = objXML.CreateElement(objParam.Nombre)
+            objElem.InnerText = objParam.Valor
             objNode.AppendChild(objElem)
         Next
         objElem = Nothing

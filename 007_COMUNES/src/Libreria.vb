@@ -46,7 +46,7 @@ Public Class Libreria
         Dim xnum As String
         Dim x As Integer
         Dim xn As String
-        Dim lnLargo, lnSuma As String
+        Dim lnLargo, lnLargoPesos As String
         Dim lnacum As Integer
         Dim xRes As String
         Dim lnFactor As Integer
@@ -56,7 +56,7 @@ Public Class Libreria
         Rut = Rut.Replace("-", "")    'elimina -
         Rut = Rut.Replace(".", "")   'elimina 
 
-        Dim xm As String
+        Dim Pesos As String
         If Rut = "0" Or Rut = "" Then : Return (False) : End If
 
         ' After dots and dashes are stripped, the last character is the check digit. The rest must
@@ -73,13 +73,13 @@ Public Class Libreria
         ' Weights apply from the rightmost digit leftward: 2,3,4,5,6,7, then 2,3 again. The string
         ' holds 12 weights, so a numeric part longer than 12 digits makes Substring throw. Example
         ' for 12345678: 8·2+7·3+6·4+5·5+4·6+3·7+2·2+1·3 = 138.
-        xm = "765432765432"
+        Pesos = "765432765432"
         lnLargo = CStr(lc_Rut_Num.Length)
-        lnSuma = CStr(xm.Length)
+        lnLargoPesos = CStr(Pesos.Length)
         lnacum = 0
         For x = 1 To CInt(lnLargo)
             xnum = lc_Rut_Num.Substring(CDbl(lnLargo) - x, 1)
-            xn = xm.Substring(CDbl(lnSuma) - x, 1)
+            xn = Pesos.Substring(CDbl(lnLargoPesos) - x, 1)
             lnacum = lnacum + (CInt(xnum) * CInt(xn))
         Next
 
@@ -111,7 +111,7 @@ Public Class Libreria
         Dim xnum As String
         Dim x As Integer
         Dim xn As String
-        Dim lnLargo, lnSuma As String
+        Dim lnLargo, lnLargoPesos As String
         Dim lnacum As Integer
         Dim xRes As String
         Dim lnFactor As Integer
@@ -123,7 +123,7 @@ Public Class Libreria
 
         lc_Rut_Num = Rut
 
-        Dim xm As String
+        Dim Pesos As String
         If Rut = "0" Or Rut = "" Then : Return ("") : End If
 
         If IsNumeric(lc_Rut_Num) Then
@@ -131,13 +131,13 @@ Public Class Libreria
         Else
             Return ("")
         End If
-        xm = "765432765432"
+        Pesos = "765432765432"
         lnLargo = CStr(lc_Rut_Num.Length)
-        lnSuma = CStr(xm.Length)
+        lnLargoPesos = CStr(Pesos.Length)
         lnacum = 0
         For x = 1 To CInt(lnLargo)
             xnum = lc_Rut_Num.Substring(CDbl(lnLargo) - x, 1)
-            xn = xm.Substring(CDbl(lnSuma) - x, 1)
+            xn = Pesos.Substring(CDbl(lnLargoPesos) - x, 1)
             lnacum = lnacum + (CInt(xnum) * CInt(xn))
         Next
 
@@ -501,12 +501,12 @@ Public Class Libreria
 
     Public Function GetParametroXMLDs(ByVal MyDataSet As DataSet, ByVal NomParametro As String) As String
         Dim xNode As XmlNode
-        Dim XmlError As New XmlDocument
+        Dim XmlDoc As New XmlDocument
         Try
-            XmlError.LoadXml(MyDataSet.GetXml)
+            XmlDoc.LoadXml(MyDataSet.GetXml)
             ' NomParametro goes into the XPath unquoted and must be a valid element name. "" means
             ' not found, and "-1" means the DataSet or query failed.
-            xNode = XmlError.SelectSingleNode("//" & NomParametro)
+            xNode = XmlDoc.SelectSingleNode("//" & NomParametro)
             If Not xNode Is Nothing Then
                 Return (xNode.InnerText)
             Else
@@ -518,10 +518,10 @@ Public Class Libreria
     End Function
     Public Function GetParametroXMLString(ByVal MyString As String, ByVal NomParametro As String) As String
         Dim xNode As XmlNode
-        Dim XmlError As New XmlDocument
+        Dim XmlDoc As New XmlDocument
         Try
-            XmlError.LoadXml(MyString)
-            xNode = XmlError.SelectSingleNode("//" & NomParametro)
+            XmlDoc.LoadXml(MyString)
+            xNode = XmlDoc.SelectSingleNode("//" & NomParametro)
             If Not xNode Is Nothing Then
                 Return (xNode.InnerText)
             Else
@@ -533,13 +533,13 @@ Public Class Libreria
     End Function
     Public Function RecuperarVariableSesion(ByVal MyDataSet As DataSet, ByVal NomVariable As String) As String
         Dim xNode As XmlNode
-        Dim XmlError As New XmlDocument
+        Dim XmlDoc As New XmlDocument
         Try
-            XmlError.LoadXml(MyDataSet.GetXml)
+            XmlDoc.LoadXml(MyDataSet.GetXml)
             ' NomVariable is placed inside single quotes in the XPath. A name containing an
             ' apostrophe makes the query fail and returns "", the same as a missing variable. A
             ' usuario1 row without ctx_valor also ends in "".
-            xNode = XmlError.SelectSingleNode("//usuario1[ctxID = '" & NomVariable & "']")
+            xNode = XmlDoc.SelectSingleNode("//usuario1[ctxID = '" & NomVariable & "']")
             If Not xNode Is Nothing Then
                 Return (xNode.SelectSingleNode("ctx_valor").InnerText)
             Else
@@ -554,15 +554,12 @@ Public Class Libreria
     ''' ws_error "Com_Libreria", so callers can check it with RevisaErrores.
     ''' </summary>
     Public Function LimpiarContextoSesion(ByVal sesID As String, ByVal Nombre As String) As DataSet
-        Dim MyDataSet As DataSet
         Try
             Param.Limpiar()
             Param.Agregar("sesID", sesID)
             Param.Agregar("param", Nombre)
 
-            MyDataSet = ObjSesion.LimpiarContextoSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
-
-            Return MyDataSet
+            Return ObjSesion.LimpiarContextoSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
         Catch ex As Exception
             Param.Limpiar()
             Param.Agregar("cod_error", "-2")
@@ -572,8 +569,7 @@ Public Class Libreria
             Param.Agregar("ws_error", "Com_Libreria")
             Param.Agregar("met_error", "LimpiarContextoSesion")
             Dim XmlStr As String = Param.GeneraXML("error").InnerXml
-            Dim SB As New System.Text.StringBuilder(XmlStr)
-            Dim SReader As New System.IO.StringReader(SB.ToString)
+            Dim SReader As New System.IO.StringReader(XmlStr)
             Dim MyDs As New DataSet
             MyDs.ReadXml(SReader)
             Return (MyDs)
@@ -585,10 +581,10 @@ Public Class Libreria
     ''' </summary>
     Public Function RecuperarParametro(ByVal MyDataSet As DataSet, ByVal NomParametro As String) As String
         Dim xNode As XmlNode
-        Dim XmlError As New XmlDocument
+        Dim XmlDoc As New XmlDocument
         Try
-            XmlError.LoadXml(MyDataSet.GetXml)
-            xNode = XmlError.SelectSingleNode("//usuario2[parID = '" & NomParametro & "']")
+            XmlDoc.LoadXml(MyDataSet.GetXml)
+            xNode = XmlDoc.SelectSingleNode("//usuario2[parID = '" & NomParametro & "']")
             If Not xNode Is Nothing Then
                 Return (xNode.SelectSingleNode("par_valor").InnerText)
             Else
@@ -605,10 +601,10 @@ Public Class Libreria
     ''' </summary>
     Public Function VerificaContexto(ByVal MyDataSet As DataSet) As Boolean
         Dim xNode As XmlNode
-        Dim XmlError As New XmlDocument
+        Dim XmlDoc As New XmlDocument
         Try
-            XmlError.LoadXml(MyDataSet.GetXml)
-            xNode = XmlError.SelectSingleNode("//usuario1")
+            XmlDoc.LoadXml(MyDataSet.GetXml)
+            xNode = XmlDoc.SelectSingleNode("//usuario1")
             If Not xNode Is Nothing Then
                 Return (True)
             Else
@@ -816,16 +812,13 @@ Public Class Libreria
     ''' usuario1.
     ''' </summary>
     Public Function AgregaDatosSession(ByVal sesID As String, ByVal Nombre As String, ByVal valor As String)
-        Dim MyDataSet As DataSet
         Try
             Param.Limpiar()
             Param.Agregar("sesID", sesID)
             Param.Agregar("ctxID", Nombre)
             Param.Agregar("ctx_valor", valor)
 
-            MyDataSet = ObjSesion.ActualizarDatosSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
-
-            Return MyDataSet
+            Return ObjSesion.ActualizarDatosSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
         Catch ex As Exception
             Return (ComponeMensajeError(ex, "Com_Libreria", "AgregaDatosSesion"))
         End Try
@@ -845,8 +838,7 @@ Public Class Libreria
         Param.Agregar("ws_error", ws_error)
         Param.Agregar("met_error", met_error)
         Dim XmlStr As String = Param.GeneraXML("error").InnerXml
-        Dim SB As New System.Text.StringBuilder(XmlStr)
-        Dim SReader As New System.IO.StringReader(SB.ToString)
+        Dim SReader As New System.IO.StringReader(XmlStr)
         Dim MyDs As New DataSet
         MyDs.ReadXml(SReader)
         Return (MyDs)
@@ -865,8 +857,7 @@ Public Class Libreria
         Param.Agregar("ws_error", ws_error)
         Param.Agregar("met_error", met_error)
         Dim XmlStr As String = Param.GeneraXML("error").InnerXml
-        Dim SB As New System.Text.StringBuilder(XmlStr)
-        Dim SReader As New System.IO.StringReader(SB.ToString)
+        Dim SReader As New System.IO.StringReader(XmlStr)
         Dim MyDs As New DataSet
         MyDs.ReadXml(SReader)
         Return (MyDs)
@@ -908,19 +899,19 @@ Public Class Libreria
                 ByVal XMLHijo As XmlDocument, _
                 ByVal FiltroHijo As String, _
                 ByVal NewNodoPadre As String)
-        Dim xNode, xSecondNode As XmlElement
-        Dim ele2, newEle As XmlElement
+        Dim xNode, eleCopia As XmlElement
+        Dim eleHijo, newEle As XmlElement
         xNode = CType(XmlDatos.SelectSingleNode(FiltroPadre), XmlElement)
         newEle = XmlDatos.CreateElement(NewNodoPadre)
 
         ' FiltroHijo must select only elements, since each match is cast to XmlElement. If nothing
         ' matches, an empty NewNodoPadre element is still appended. FiltroPadre must match an
         ' element, or AppendChild fails on Nothing.
-        For Each ele2 In XMLHijo.SelectNodes(FiltroHijo)
+        For Each eleHijo In XMLHijo.SelectNodes(FiltroHijo)
             ' ImportNode makes a deep copy owned by XmlDatos; a node from XMLHijo cannot be
             ' appended to another document directly.
-            xSecondNode = CType(XmlDatos.ImportNode(ele2, True), XmlElement)
-            newEle.AppendChild(xSecondNode)
+            eleCopia = CType(XmlDatos.ImportNode(eleHijo, True), XmlElement)
+            newEle.AppendChild(eleCopia)
         Next
 
         xNode.AppendChild(newEle)
@@ -1130,12 +1121,12 @@ Public Class Libreria
     End Function
     Public Function FormatearNumeroExcel(ByVal Valor As String) As String
         Try
-            Dim str As String
-            str = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
+            Dim SeparadorDecimal As String
+            SeparadorDecimal = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
             ' Every "." becomes the current culture's currency decimal separator, group dots
             ' included. For example, "1234.56" gives "1234,56" under a culture whose separator is
             ' ",".
-            Valor = Valor.Replace(".", str)
+            Valor = Valor.Replace(".", SeparadorDecimal)
             Return Valor
         Catch
             Return ("0")

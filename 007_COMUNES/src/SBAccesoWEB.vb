@@ -88,14 +88,14 @@ Public Class SBAccesoWEB
 				Return dtsRetorno
 			End If
 			
-			s.Send(ByteGet, ByteGet.Length, 0)
+			s.Send(ByteGet, ByteGet.Length, SocketFlags.None)
 			Dim arrLineas() As String
 			
 			Do
 				
 				' Each 256-byte chunk is decoded on its own, which is exact only because ASCII
 				' uses one byte per character.
-				bytes = s.Receive(RecvBytes, RecvBytes.Length, 0)
+				bytes = s.Receive(RecvBytes, RecvBytes.Length, SocketFlags.None)
 				strretorno = strretorno & Encoding.ASCII.GetString(RecvBytes, 0, bytes)
 				
 			Loop While bytes > 0
@@ -132,7 +132,7 @@ Public Class SBAccesoWEB
 			Next 
 			
 			Return dtsRetorno
-		Catch err As Exception
+		Catch ex As Exception
 			
 			dtsRetorno.Tables.Add(New DataTable("nomina"))
 			dtsRetorno.Tables("nomina").Columns.Add(New DataColumn("cod_error"))
@@ -142,7 +142,7 @@ Public Class SBAccesoWEB
 			dtsRetorno.Tables("nomina").Rows.Add(dtsRetorno.Tables("nomina").NewRow)
 			
 			dtsRetorno.Tables("nomina").Rows(0)("cod_error") = -2
-			dtsRetorno.Tables("nomina").Rows(0)("gls_error") = "No se pudo conectar via WEB a la pagina para marcar el archivo subido." & err.Message
+			dtsRetorno.Tables("nomina").Rows(0)("gls_error") = "No se pudo conectar via WEB a la pagina para marcar el archivo subido." & ex.Message
 			dtsRetorno.Tables("nomina").Rows(0)("num_error") = 5006
 			
 			Return dtsRetorno
