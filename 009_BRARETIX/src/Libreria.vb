@@ -46,13 +46,13 @@ Public Class Libreria
     ''' Dots, dashes and outer spaces are ignored.
     ''' </summary>
     Public Function ValidarRut(ByVal Rut As String) As Boolean
-        Dim d, Posicion As Integer
-        Dim M, N, s As String
+        Dim d As Integer
+        Dim DigNum, N, s As String
         Dim Aux As String
-        Dim Cadena, NumTotal As String
+        Dim LargoSerie, NumTotal As String
         Dim D3, N4, V As String
-        Dim D4, Cadena1, Total, Producto, i, j As Integer
-        Dim Sumatoria As String
+        Dim D4, Posicion, Total, Producto, i, j As Integer
+        Dim LargoRut As String
         Dim Serie As String
         Dim DigVer As String
         Dim Digito As String = ""
@@ -62,25 +62,25 @@ Public Class Libreria
         'quitando guiones y puntos
         Rut = Rut.Replace("-", "")
         Rut = Rut.Replace(".", "")
-        Dim Rut1 As String
+        Dim RutNum As String
         If Rut.Length > 0 Then
-            Rut1 = Rut.Substring(0, Rut.Length - 1)
+            RutNum = Rut.Substring(0, Rut.Length - 1)
         Else
-            Rut1 = ""
+            RutNum = ""
         End If
 
-        Dim Mdos As String
-        Dim NumMdos As Integer
+        Dim DigSerie As String
+        Dim NumDigVer As Integer
 
         If Rut = "0" Or Rut = "" Then
             Return False
 
         Else
             ' Besides letters, this rejects a one-character input, whose body is empty.
-            If IsNumeric(Rut1) Then
+            If IsNumeric(RutNum) Then
                 ' The comparison is numeric through late binding, so an all-zero body such as
                 ' "000" is rejected as well.
-                If Rut1 = 0 Then
+                If RutNum = 0 Then
                     Return False
                 End If
             Else
@@ -95,24 +95,24 @@ Public Class Libreria
             ' 12.345.678-5 is valid. A body longer than the 12 weights makes the weight index
             ' negative and Substring throws.
             Serie = "765432765432"
-            Sumatoria = CStr(Rut1.Length) 'longitud del num del campo
-            Cadena = CStr(Serie.Length) 'longitud de la serie
+            LargoRut = CStr(RutNum.Length) 'longitud del num del campo
+            LargoSerie = CStr(Serie.Length) 'longitud de la serie
             Total = 0
-            For Cadena1 = 1 To CStr(Sumatoria)
-                M = Rut1.Substring(Sumatoria - Cadena1, 1) 'valor del campo
-                Mdos = Serie.Substring(Cadena - Cadena1, 1) 'valor del campo serie
-                Total = Total + CInt(M) * CInt(Mdos) 'Producto de las acumulacion
+            For Posicion = 1 To LargoRut
+                DigNum = RutNum.Substring(LargoRut - Posicion, 1) 'valor del campo
+                DigSerie = Serie.Substring(LargoSerie - Posicion, 1) 'valor del campo serie
+                Total = Total + CInt(DigNum) * CInt(DigSerie) 'Producto de las acumulacion
             Next
-            ' NumMdos ranges from 1 to 11. 11 maps to "0" and 10 to "K", the only letter a check
+            ' NumDigVer ranges from 1 to 11. 11 maps to "0" and 10 to "K", the only letter a check
             ' digit can take.
-            NumMdos = 11 - (Total Mod 11)
-            Select Case NumMdos
+            NumDigVer = 11 - (Total Mod 11)
+            Select Case NumDigVer
                 Case 11
                     DigVer = "0"
                 Case 10
                     DigVer = "K"
                 Case Else
-                    DigVer = CStr(NumMdos)
+                    DigVer = CStr(NumDigVer)
             End Select
             ' ToUpper lets a lowercase k pass.
             If Digito.ToUpper = DigVer Then 'checkeo digito ingresado por el sistema
@@ -130,13 +130,13 @@ Public Class Libreria
     ''' zero or non-numeric bodies return "". Example: "12345678" gives "5".
     ''' </summary>
     Public Function CalculaDVRUT(ByVal Rut As String) As String
-        Dim d, Posicion As Integer
-        Dim M, N, s As String
+        Dim d As Integer
+        Dim DigNum, N, s As String
         Dim Aux As String
-        Dim Cadena, NumTotal As String
+        Dim LargoSerie, NumTotal As String
         Dim D3, N4, V As String
-        Dim D4, Cadena1, Total, Producto, i, j As Integer
-        Dim Sumatoria As String
+        Dim D4, Posicion, Total, Producto, i, j As Integer
+        Dim LargoRut As String
         Dim Serie As String
         Dim DigVer As String
         Dim Rut2 As String
@@ -148,19 +148,19 @@ Public Class Libreria
         'quitando guiones y puntos
         Rut = Rut.Replace("-", "")
         Rut = Rut.Replace(".", "")
-        Dim Rut1 As String
+        Dim RutNum As String
         ' Unlike ValidarRut, the whole cleaned string is the body here.
-        Rut1 = Rut
+        RutNum = Rut
         Dim Digito As String
-        Dim Mdos As String
-        Dim NumMdos As Integer
+        Dim DigSerie As String
+        Dim NumDigVer As Integer
 
         If Rut = "0" Or Rut = "" Then
             Return ""
 
         Else
-            If IsNumeric(Rut1) Then
-                If Rut1 = 0 Then
+            If IsNumeric(RutNum) Then
+                If RutNum = 0 Then
                     Return ""
                 End If
             Else
@@ -168,22 +168,22 @@ Public Class Libreria
 
             End If
             Serie = "765432765432"
-            Sumatoria = CStr(Rut1.Length) 'longitud del num del campo
-            Cadena = CStr(Serie.Length) 'longitud de la serie
+            LargoRut = CStr(RutNum.Length) 'longitud del num del campo
+            LargoSerie = CStr(Serie.Length) 'longitud de la serie
             Total = 0
-            For Cadena1 = 1 To CStr(Sumatoria)
-                M = Rut1.Substring(Sumatoria - Cadena1, 1) 'valor del campo
-                Mdos = Serie.Substring(Cadena - Cadena1, 1) 'valor del campo serie
-                Total = Total + CInt(M) * CInt(Mdos) 'Producto de las acumulacion
+            For Posicion = 1 To LargoRut
+                DigNum = RutNum.Substring(LargoRut - Posicion, 1) 'valor del campo
+                DigSerie = Serie.Substring(LargoSerie - Posicion, 1) 'valor del campo serie
+                Total = Total + CInt(DigNum) * CInt(DigSerie) 'Producto de las acumulacion
             Next
-            NumMdos = 11 - (Total Mod 11)
-            Select Case NumMdos
+            NumDigVer = 11 - (Total Mod 11)
+            Select Case NumDigVer
                 Case 11
                     DigVer = "0"
                 Case 10
                     DigVer = "K"
                 Case Else
-                    DigVer = CStr(NumMdos)
+                    DigVer = CStr(NumDigVer)
             End Select
             Return DigVer
 
@@ -242,36 +242,36 @@ Public Class Libreria
     Public Function FormatearRut(ByVal sRut As String)
 
         Dim I, D As Integer
-        Dim Rut, Rut1, rut_invertido As String
+        Dim Rut, RutInvertido, RutFormateadoInvertido As String
 
         ' Replace drops every space, inner ones too, not only those at the ends.
         Rut = sRut.Replace(" ", "") 'Sacar los espacios en blanco al inicio y final del Rut 
-        Rut1 = ""
+        RutInvertido = ""
         'elimina el formateo anterior que halla sido realizado.
         Rut = DesFormatearRut(Rut)
         'Se almacena la longitud de rut en la variable i.
         I = Rut.Length
         'Se recorre ese rut inverso.
         While (I >= 1)
-            Rut1 = Rut1 + Rut.Substring(I - 1, 1)
+            RutInvertido = RutInvertido + Rut.Substring(I - 1, 1)
             I = I - 1
         End While
         'Se formatea con los puntos.
-        rut_invertido = Rut1.Substring(0, 1) + "-"
+        RutFormateadoInvertido = RutInvertido.Substring(0, 1) + "-"
         D = 0
         For I = 2 To Rut.Length
             If D = 3 Then
-                rut_invertido = rut_invertido & "."
+                RutFormateadoInvertido = RutFormateadoInvertido & "."
                 D = 1
             Else
                 D = D + 1
             End If
-            rut_invertido = rut_invertido & Rut1.Substring(I - 1, 1)
+            RutFormateadoInvertido = RutFormateadoInvertido & RutInvertido.Substring(I - 1, 1)
         Next
         'Se deja el rut en su sentido original.
-        I = rut_invertido.Length
+        I = RutFormateadoInvertido.Length
         While (I >= 1)
-            FormatearRut = FormatearRut & rut_invertido.Substring(I - 1, 1)
+            FormatearRut = FormatearRut & RutFormateadoInvertido.Substring(I - 1, 1)
             I = I - 1
         End While
 
@@ -316,9 +316,9 @@ Public Class Libreria
     ''' </summary>
     Public Function FormatearMonto(ByVal Monto As String, Optional ByVal FormatoPara As String = "ANTIGUO", Optional ByVal CultuIdioma As String = "es-CL") As String
 
-        Dim a As Double
-        Dim b As Double
-        Dim c As Long
+        Dim Diferencia As Double
+        Dim MontoNumerico As Double
+        Dim MontoRedondeado As Long
         Dim iDecimal As Decimal
         Dim SimbDecimal As Object
 
@@ -330,13 +330,13 @@ Public Class Libreria
                     ' reads a dot as the decimal point regardless of culture, and the format drops
                     ' decimals by rounding.
                     If Monto <> "0" Then
-                        c = System.Math.Round(Val(Monto), 0)
-                        a = c - Val(Monto)
-                        If a = 0 Then
+                        MontoRedondeado = System.Math.Round(Val(Monto), 0)
+                        Diferencia = MontoRedondeado - Val(Monto)
+                        If Diferencia = 0 Then
                             Monto = CStr(System.Math.Round(Val(Monto), 0))
                         End If
-                        b = Val(Monto)
-                        Monto = String.Format("{0:#,###}", b)
+                        MontoNumerico = Val(Monto)
+                        Monto = String.Format("{0:#,###}", MontoNumerico)
                         ' The format uses the current culture's group separator. Replacing commas
                         ' forces dot grouping when that separator is a comma, so 1234567 prints as
                         ' 1.234.567.
@@ -354,27 +354,27 @@ Public Class Libreria
                     SimbDecimal = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
                     Monto = Monto.Replace(".", SimbDecimal)
 
-                    Dim nfi1 As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
+                    Dim FormatoNumero As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
                     iDecimal = CDec(Monto)
                     ' "N" applies the group and decimal separators and the digit count of
                     ' CultuIdioma, not those of the current culture.
-                    Monto = iDecimal.ToString("N", nfi1)
+                    Monto = iDecimal.ToString("N", FormatoNumero)
 
                 Case "HTML"
                     SimbDecimal = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
                     Monto = Monto.Replace(".", SimbDecimal)
 
-                    Dim nfi1 As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
+                    Dim FormatoNumero As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
                     iDecimal = CDec(Monto)
-                    Monto = iDecimal.ToString("N", nfi1)
+                    Monto = iDecimal.ToString("N", FormatoNumero)
 
                 Case "MONEDA"
                     ' MONEDA skips the dot replacement, so Monto must already use the current
                     ' culture's decimal separator.
-                    Dim nfi1 As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
+                    Dim FormatoNumero As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
 
                     iDecimal = CDec(Monto)
-                    Monto = "$ " & iDecimal.ToString("N", nfi1)
+                    Monto = "$ " & iDecimal.ToString("N", FormatoNumero)
 
                 Case "GRILLA"
                     'seccion para dejar el monto como decimal en el grid
@@ -795,8 +795,7 @@ Public Class Libreria
         Param.Agregar("met_error", met_error)
         Dim StrXmlError, StrXmlErrorLimpio As String
         StrXmlError = Param.GeneraXML("error").InnerXml
-        Dim sb As New System.Text.StringBuilder(StrXmlError)
-        Dim sr As New StringReader(sb.ToString())
+        Dim sr As New StringReader(StrXmlError)
         MyDataSet = New DataSet
         MyDataSet.ReadXml(sr)
 
@@ -821,8 +820,7 @@ Public Class Libreria
         Param.Agregar("met_error", met_error)
         Dim StrXmlError, StrXmlErrorLimpio As String
         StrXmlError = Param.GeneraXML("error").InnerXml
-        Dim sb As New System.Text.StringBuilder(StrXmlError)
-        Dim sr As New StringReader(sb.ToString())
+        Dim sr As New StringReader(StrXmlError)
         MyDataSet = New DataSet
         MyDataSet.ReadXml(sr)
 
@@ -841,8 +839,7 @@ Public Class Libreria
             Param.Limpiar()
             Param.Agregar("sesID", sesID)
             Param.Agregar("param", Nombre)
-            MyDataSet = ObjSesion.LimpiarContextoSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
-            Return MyDataSet
+            Return ObjSesion.LimpiarContextoSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
 
         Catch ex As Exception
 
@@ -855,8 +852,7 @@ Public Class Libreria
             Param.Agregar("ws_error", "Com_Libreria")
             Param.Agregar("met_error", "LimpiarContextoSesion")
             StrXmlError = Param.GeneraXML("error").InnerXml
-            Dim sb As New System.Text.StringBuilder(StrXmlError)
-            Dim sr As New StringReader(sb.ToString())
+            Dim sr As New StringReader(StrXmlError)
             MyDataSet = New DataSet
             MyDataSet.ReadXml(sr)
 
@@ -1172,15 +1168,13 @@ Public Class Libreria
     ''' On failure returns an error DataSet instead of throwing.
     ''' </summary>
     Public Function AgregaDatosSession(ByVal sesID As String, ByVal Nombre As String, ByVal valor As String)
-        Dim MyDataSet As DataSet
         Try
 
             Param.Limpiar()
             Param.Agregar("sesID", sesID)
             Param.Agregar("ctxID", Nombre)
             Param.Agregar("ctx_valor", valor)
-            MyDataSet = ObjSesion.ActualizarDatosSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
-            Return MyDataSet
+            Return ObjSesion.ActualizarDatosSesion(StrKeyConn, Param.GeneraDocXML("parametros"))
 
         Catch myex As Exception
 
@@ -1244,7 +1238,7 @@ Public Class Libreria
     Public Function RevisaErrores(ByVal DsError As DataSet, ByRef GlsError As String, ByRef SrcError As String, ByRef WsError As String, ByRef MetError As String, ByRef NumError As String) As String
 
         Dim cod_error, tabla As String
-        Dim ind, ind_fila As Integer
+        Dim ind, num_filas As Integer
         Dim Reg As DataRow
 
         GlsError = ""
@@ -1263,8 +1257,8 @@ Public Class Libreria
         For ind = 0 To DsError.Tables.Count - 1
             With DsError.Tables(ind)
                 tabla = LCase(.TableName)
-                ind_fila = .Rows.Count
-                If ind_fila = 0 Then Continue For
+                num_filas = .Rows.Count
+                If num_filas = 0 Then Continue For
 
                 ' Only the first row of a table is examined. A table with rows but no cod_error
                 ' column is skipped.
@@ -1385,27 +1379,27 @@ Public Class Libreria
         ' Output uses CultuIdioma's separators. With es-CL, 1234567 as PESOS gives "$ 1.234.567"
         ' and 1234.5 as UF gives "UF 1.234,5000". The third section prints "Zero" for values such
         ' as "0.00" that passed the earlier check.
-        Dim nfi1 As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
+        Dim FormatoNumero As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo(CultuIdioma, False).NumberFormat
         Dim ValorRetorno As String
         Select Case formato
             Case "PESOS"
                 If Simbolo Then
-                    ValorRetorno = iDecimal.ToString("$ #,##0;$-#,##0;Zero", nfi1)
+                    ValorRetorno = iDecimal.ToString("$ #,##0;$-#,##0;Zero", FormatoNumero)
                 Else
-                    ValorRetorno = iDecimal.ToString("#,##0;-#,##0;Zero", nfi1)
+                    ValorRetorno = iDecimal.ToString("#,##0;-#,##0;Zero", FormatoNumero)
                 End If
             Case "UF"
                 If Simbolo Then
-                    ValorRetorno = iDecimal.ToString("UF #,##0.0000;UF-#,##0.0000;Zero", nfi1)
+                    ValorRetorno = iDecimal.ToString("UF #,##0.0000;UF-#,##0.0000;Zero", FormatoNumero)
                 Else
-                    ValorRetorno = iDecimal.ToString("#,##0.0000; -#,##0.0000;Zero", nfi1)
+                    ValorRetorno = iDecimal.ToString("#,##0.0000; -#,##0.0000;Zero", FormatoNumero)
                 End If
             ' Any code other than PESOS and UF is formatted as US dollars with two decimals.
             Case Else
                 If Simbolo Then
-                    ValorRetorno = iDecimal.ToString("US$ #,##0.00;US$-#,##0.00;Zero", nfi1)
+                    ValorRetorno = iDecimal.ToString("US$ #,##0.00;US$-#,##0.00;Zero", FormatoNumero)
                 Else
-                    ValorRetorno = iDecimal.ToString("#,##0.00; -#,##0.00;Zero", nfi1)
+                    ValorRetorno = iDecimal.ToString("#,##0.00; -#,##0.00;Zero", FormatoNumero)
                 End If
         End Select
 
