@@ -128,16 +128,16 @@ Module Funciones
                             dsIniResult = ServIni.ACTUALIZA_AVISOS(strKeyConn, param.GeneraDocXML("parametros"))
                             Dim mensajerechazo As String = "<rechazo>"
 
-                            For Each whatevernodemensaje As Xml.XmlNode In xmlnode
+                            For Each nodeerror As Xml.XmlNode In xmlnode
 
                                     ' The positions are fixed: the first child of ERROR is taken
                                     ' as the code and the second as the message. A reply with its
                                     ' elements in another order is read wrongly or throws.
-                                    If whatevernodemensaje.ChildNodes.Item(0).ChildNodes.Item(0).InnerText <> "0" Then
+                                    If nodeerror.ChildNodes.Item(0).ChildNodes.Item(0).InnerText <> "0" Then
                                         mensajerechazo &= "<Tema>"
                                         mensajerechazo &= "<tma_id>" & dsInitiative.Tables(0).Rows(REC)("IDTEMA").ToString & "</tma_id>"
-                                        mensajerechazo &= "<cod_rechazo>" & whatevernodemensaje.ChildNodes.Item(0).ChildNodes.Item(0).InnerText & "</cod_rechazo>"
-                                        mensajerechazo &= "<mot_rechazo><![CDATA[" & whatevernodemensaje.ChildNodes.Item(1).ChildNodes.Item(0).InnerText & "]]></mot_rechazo>"
+                                        mensajerechazo &= "<cod_rechazo>" & nodeerror.ChildNodes.Item(0).ChildNodes.Item(0).InnerText & "</cod_rechazo>"
+                                        mensajerechazo &= "<mot_rechazo><![CDATA[" & nodeerror.ChildNodes.Item(1).ChildNodes.Item(0).InnerText & "]]></mot_rechazo>"
                                         mensajerechazo &= "</Tema>"
                                     End If
                             Next
@@ -330,9 +330,9 @@ Module Funciones
                                     xmlnodeMensaje = xmldoc.SelectNodes("//MENSAJE[ERROR]")
 
                                     Dim i As Integer = 0
-                                    Dim tot1 As Integer
+                                    Dim TotDetalles As Integer
 
-                                    tot1 = xmldoc.SelectNodes("//REGISTRODETALLE").Count - 1
+                                    TotDetalles = xmldoc.SelectNodes("//REGISTRODETALLE").Count - 1
 
                                     Dim mensajerechazo As String
 
@@ -362,7 +362,7 @@ Module Funciones
                                         Next
 
                                         For Each nodedetail In xmlnode
-                                            For i = 0 To tot1
+                                            For i = 0 To TotDetalles
                                                 If nodedetail.ChildNodes.Item(i).ChildNodes.Item(2).ChildNodes.Item(0).InnerText <> "0" Then
                                                     mensajerechazo &= "<detalles>"
                                                     mensajerechazo &= "<detid>" & nodedetail.ChildNodes.Item(i).ChildNodes.Item(0).InnerText & "</detid>"
@@ -477,8 +477,8 @@ Module Funciones
                         xmlnodeMensaje = xmldoc.SelectNodes("//usuario1")
 
                         Dim febos_estado As String = "24"
-                        Dim Estado As String
-                        Estado = "<rechazo>"
+                        Dim MensajeRechazo As String
+                        MensajeRechazo = "<rechazo>"
                         For Each nodemensaje In xmlnodeMensaje
                                 ' febos_estado keeps the value from the last usuario1 node read,
                                 ' with dashes removed. For example, "-21" becomes "21". When no
@@ -486,13 +486,13 @@ Module Funciones
                                 ' order status below.
                                 febos_estado = nodemensaje.ChildNodes.Item(0).ChildNodes.Item(0).InnerText.Replace("-", "")
                                 If nodemensaje.ChildNodes.Item(0).ChildNodes.Item(0).InnerText <> "0" Then
-                                    Estado &= "<detalles>"
-                                    Estado &= "<cod_rechazo>" & febos_estado & "</cod_rechazo>"
-                                    Estado &= "<mot_rechazo>" & nodemensaje.ChildNodes.Item(1).ChildNodes.Item(0).InnerText & "</mot_rechazo>"
-                                    Estado &= "</detalles>"
+                                    MensajeRechazo &= "<detalles>"
+                                    MensajeRechazo &= "<cod_rechazo>" & febos_estado & "</cod_rechazo>"
+                                    MensajeRechazo &= "<mot_rechazo>" & nodemensaje.ChildNodes.Item(1).ChildNodes.Item(0).InnerText & "</mot_rechazo>"
+                                    MensajeRechazo &= "</detalles>"
                                 End If
                         Next
-                        Estado &= "</rechazo>"
+                        MensajeRechazo &= "</rechazo>"
 
                         param.Limpiar()
                         param.Agregar("ORDID", dsInitiative.Tables(0).Rows(REC)("ORDID").ToString)
@@ -505,7 +505,7 @@ Module Funciones
 
                         param.Limpiar()
                         param.Agregar("ORDID", dsInitiative.Tables(0).Rows(REC)("ORDID").ToString)
-                        param.Agregar("MOTIVO", Estado)
+                        param.Agregar("MOTIVO", MensajeRechazo)
                         Dim dsMensajeRechazo As System.Data.DataSet
                         dsMensajeRechazo = ServIni.ACTUALIZA_RECHAZO(strKeyConn, param.GeneraDocXML("parametros"))
                     End If

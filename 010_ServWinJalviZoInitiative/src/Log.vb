@@ -6,26 +6,26 @@ Public Class Log
         Dim Idx As Integer
         ' Nothing is written unless IndLogEnviaArchivo is exactly "S".
         If ConfigurationSettings.AppSettings.Get("IndLogEnviaArchivo") = "S" Then
-            Dim File As StreamWriter
+            Dim Archivo As StreamWriter
             Try
                 Dim Archivolog As String = ConfigurationSettings.AppSettings.Get("ArchivoEnvioArchivolog")
 
                 ' One file per day, opened in append mode. The last four characters are dropped
                 ' and the date is inserted before the extension, so "envio.log" becomes "envio" +
                 ' yyyyMMdd + ".log".
-                File = New StreamWriter(Archivolog.Remove(Archivolog.Length - 4, 4) & Format(Now(), "yyyyMMdd").ToString & Path.GetExtension(Archivolog), True)
+                Archivo = New StreamWriter(Archivolog.Remove(Archivolog.Length - 4, 4) & Format(Now(), "yyyyMMdd") & Path.GetExtension(Archivolog), True)
                 Try
-                    File.WriteLine("-----------------------------------------------------------------------------------------")
-                    File.WriteLine("Fecha Hora  :   " & Now.ToString)
+                    Archivo.WriteLine("-----------------------------------------------------------------------------------------")
+                    Archivo.WriteLine("Fecha Hora  :   " & Now.ToString)
                     ' Campos and Valores are paired by position, so Valores needs at least as many
                     ' "|" parts as Campos.
                     For Idx = 0 To Campos.Split("|").Length - 1
-                        File.WriteLine("" & Campos.Split("|")(Idx) & "    :   " & Valores.Split("|")(Idx))
+                        Archivo.WriteLine(Campos.Split("|")(Idx) & "    :   " & Valores.Split("|")(Idx))
                     Next
-                    File.WriteLine("-----------------------------------------------------------------------------------------")
+                    Archivo.WriteLine("-----------------------------------------------------------------------------------------")
                 Catch
                 End Try
-                File.Close()
+                Archivo.Close()
             Catch ex As Exception
             End Try
         End If
