@@ -322,7 +322,7 @@ Public Class Log
 
                 'Escribimos Inicio del Log
                 For intpos = 0 To Campos.Split("|").Length - 1
-                    objFileAccess.WriteLine("" & Campos.Split("|")(intpos) & "    :   " & Valores.Split("|")(intpos))
+                    objFileAccess.WriteLine(Campos.Split("|")(intpos) & "    :   " & Valores.Split("|")(intpos))
                 Next
                 'Escribimos el pie del Log
                 objFileAccess.WriteLine("-----------------------------------------------------------------------------------------")
