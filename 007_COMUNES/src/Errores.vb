@@ -6,9 +6,9 @@ Namespace TBIL
     Public Class Errores
 
         ''' <summary>
-        ''' Reads cod_error as Libreria.RevisaErrores does and returns it (0 = no error). The two flags
-        ''' are not named by any caller; read plainly, the first shows gls_error in idMsgError and the
-        ''' second sends the browser to the page the PagError setting names.
+        ''' Reads cod_error as Libreria.RevisaErrores does and returns it (0 = no error). On an error,
+        ''' MostrarMensaje shows gls_error in idMsgError and Redirigir sends the browser to the page the
+        ''' PagError setting names.
         ''' </summary>
         Public Function RevisarErrores(ByVal ds As DataSet, ByVal idMsgError As Com_MsgError, ByVal Response As HttpResponse, ByVal Aplicacion As String, ByVal Servicio As String, ByVal MostrarMensaje As Boolean, ByVal Redirigir As Boolean, Optional ByVal Sesion As Object = Nothing) As Integer
             Dim GlsError, SrcError, WsError, MetError, NumError As String
